@@ -200,6 +200,18 @@ Partial Module App
     End Sub
 
     ''' <summary>
+    ''' Set when the main window closes, so Form2's handlers ignore the controls being torn down.
+    ''' </summary>
+    Friend Application_Closing As Boolean
+
+    ''' <summary>
+    ''' Empties the object list; the meshes it shares are owned by the DirectX layer.
+    ''' </summary>
+    Friend Sub Applicaton_DestroyObjects()
+        ReDim Objects_3D(-1)
+    End Sub
+
+    ''' <summary>
     ''' Sounds are stopped first. Bullet_Close empties the physics world so InitObjects can
     ''' rebuild it.
     ''' </summary>

@@ -329,7 +329,7 @@ Module Bullet
                         ' is range-checked before Objects_3D is indexed.
                         Dim ObjColldingIndex As Integer = DX_FindCollidingObject(ObjIndex)
                         If ObjColldingIndex >= 0 AndAlso Objects_3D(ObjColldingIndex).ObjType = ObjTypes.CLOTH AndAlso Not Objects_3D(ObjIndex).Shooted Then
-                            Dim mass As Single = Bullet_Object_GetMass(ObjIndex)
+                            Dim mass As Single = Bullet_Object_GetMass(Objects_3D(ObjIndex).BulletIndex)
                             ' Adds an impulse of -0.25 * mass * velocity, which takes a quarter of
                             ' the ball's momentum off against the cloth.
                             Bullet_Object_ApplyCentralImpulse(Objects_3D(ObjIndex).BulletIndex, Objects_3D(ObjIndex).GlobalSpeed * -mass * 0.25F)

@@ -3,7 +3,6 @@ Option Strict On
 Option Infer Off
 Imports Microsoft.DirectX
 Imports Microsoft.DirectX.Direct3D
-Imports Microsoft.DirectX.DirectSound
 Imports Microsoft.VisualBasic
 Imports System.Threading
 
@@ -92,6 +91,17 @@ Module DirectX
 
         DirectX_Effects.Effects_Init(False)
 
+    End Sub
+
+    ''' <summary>
+    ''' The counterpart of DX_Open: effects and render targets first, then the device.
+    ''' </summary>
+    Friend Sub DX_Close()
+        DirectX_Effects.Effects_Close()
+        If DX_Device IsNot Nothing Then
+            DX_Device.Dispose()
+            DX_Device = Nothing
+        End If
     End Sub
 
     Friend Sub DX_Resize(ByVal Wnd As Control)

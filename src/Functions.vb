@@ -11,6 +11,11 @@ Imports DX3D = Microsoft.DirectX.Direct3D
 
 Module Functions
 
+    ''' <summary>
+    ''' Degrees to radians, as KRAD in DirectX.vb.
+    ''' </summary>
+    Friend Const Deg2Rad As Single = CSng(System.Math.PI / 180.0)
+
 
     '----------------------------------------------------------------------------------------------
     ' GET ADDRESS OF AN OBJECT   (obj must be local variable AND pinned with GCHandleType.Pinned
@@ -19,9 +24,9 @@ Module Functions
     Friend Function VarPtr(ByVal e As Object) As IntPtr
         Dim gc As System.Runtime.InteropServices.GCHandle
         gc = System.Runtime.InteropServices.GCHandle.Alloc(e, GCHandleType.Pinned)
-        Dim gch As Integer = gc.AddrOfPinnedObject().ToInt32()
+        Dim gch As IntPtr = gc.AddrOfPinnedObject()
         gc.Free()
-        Return New IntPtr(gch)
+        Return gch
     End Function
 
     'version that returns an INTEGER.... 
@@ -181,6 +186,22 @@ Module Functions
         Return temp
     End Function
 
+    ''' <summary>
+    ''' Each point through m as (x, y, z, 1), with w raised to at least epsW before the divide, so
+    ''' points behind the light's near side stay finite. dst is resized to src.
+    ''' </summary>
+    Friend Sub TransformWithWClip_2(ByVal src() As DX.Vector3, ByRef dst() As DX.Vector3, ByVal m As DX.Matrix, ByVal epsW As Single)
+        ReDim dst(src.Length - 1)
+        For i As Integer = 0 To src.Length - 1
+            Dim v As DX.Vector3 = src(i)
+            Dim w As Single = v.X * m.M14 + v.Y * m.M24 + v.Z * m.M34 + m.M44
+            If w < epsW Then w = epsW
+            dst(i) = VEC3((v.X * m.M11 + v.Y * m.M21 + v.Z * m.M31 + m.M41) / w, _
+                          (v.X * m.M12 + v.Y * m.M22 + v.Z * m.M32 + m.M42) / w, _
+                          (v.X * m.M13 + v.Y * m.M23 + v.Z * m.M33 + m.M43) / w)
+        Next
+    End Sub
+
     Public Function SweptSpherePlaneIntersect(ByRef t0 As Single, ByRef t1 As Single, ByVal _plane As DX.Plane, ByVal sphere As BoundingSphere, ByVal sweepDir As DX.Vector3) As Boolean
         'Time of intersection with near and far side of the sphere
         'distance from each sphere vert to the plane. 
@@ -339,6 +360,32 @@ Module Functions
         Public nVertexLUT() As Integer ' Lookup for index retrieval of Negative Vertex  
         Public pntList() As Vector3 ' Buffer for arbitrary reference point and testing radii
 
+        Private Shared Function PlaneOf(ByVal a As Single, ByVal b As Single, ByVal c As Single, ByVal d As Single) As DX.Plane
+            Dim l As Single = VEC3(a, b, c).Length
+            PlaneOf.A = a / l : PlaneOf.B = b / l : PlaneOf.C = c / l : PlaneOf.D = d / l
+        End Function
+
+        ''' <summary>
+        ''' The six planes of a view-projection (row vectors, clip Z in 0..1), normalized and facing
+        ''' inward: left, right, bottom, top, near, far.
+        ''' </summary>
+        Public Sub Init(ByVal viewProj As DX.Matrix)
+            Dim m As DX.Matrix = viewProj
+            ReDim camPlanes(5)
+            ReDim nVertexLUT(5)
+            camPlanes(0) = PlaneOf(m.M14 + m.M11, m.M24 + m.M21, m.M34 + m.M31, m.M44 + m.M41)
+            camPlanes(1) = PlaneOf(m.M14 - m.M11, m.M24 - m.M21, m.M34 - m.M31, m.M44 - m.M41)
+            camPlanes(2) = PlaneOf(m.M14 + m.M12, m.M24 + m.M22, m.M34 + m.M32, m.M44 + m.M42)
+            camPlanes(3) = PlaneOf(m.M14 - m.M12, m.M24 - m.M22, m.M34 - m.M32, m.M44 - m.M42)
+            camPlanes(4) = PlaneOf(m.M13, m.M23, m.M33, m.M43)
+            camPlanes(5) = PlaneOf(m.M14 - m.M13, m.M24 - m.M23, m.M34 - m.M33, m.M44 - m.M43)
+            For i As Integer = 0 To 5
+                ' Point_N(j) takes the minimum X, Y, Z for bits 1, 2, 4 of j, so these bits make it
+                ' the corner farthest along the inward normal.
+                nVertexLUT(i) = If(camPlanes(i).A < 0, 1, 0) Or If(camPlanes(i).B < 0, 2, 0) Or If(camPlanes(i).C < 0, 4, 0)
+            Next
+        End Sub
+
         ' Tests if a BoundingSphere is within our frustum
         '
         ' Returns:
@@ -463,6 +510,22 @@ Module Functions
         ''' Centroid, Size and the corner functions assume minPt is at most maxPt on every axis.
         ''' </summary>
         Public minPt, maxPt As DX.Vector3
+
+        ''' <summary>
+        ''' An empty box, inside out, so that the first Merge sets both corners.
+        ''' </summary>
+        Public Sub Init()
+            minPt = VEC3(Single.MaxValue, Single.MaxValue, Single.MaxValue)
+            maxPt = VEC3(-Single.MaxValue, -Single.MaxValue, -Single.MaxValue)
+        End Sub
+
+        ' The box around the points.
+        Public Sub Init(ByVal points() As DX.Vector3)
+            Init()
+            For Each p As DX.Vector3 In points
+                Merge(p)
+            Next
+        End Sub
 
         Public Sub Init(ByVal bbox As BoundingBox)
             minPt = bbox.minPt

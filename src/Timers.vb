@@ -22,6 +22,14 @@ Module Timers
   Dim newTime(10) As Double
   Dim oldTime(10) As Double
 
+  ' The high-resolution clock, in ticks of QueryPerformanceFrequency per second.
+  Private Sub QueryPerformanceCounter(ByRef count As Long)
+    count = Stopwatch.GetTimestamp()
+  End Sub
+  Private Sub QueryPerformanceFrequency(ByRef freq As Long)
+    freq = Stopwatch.Frequency
+  End Sub
+
   Private Sub InitTimers()
     QueryPerformanceFrequency(frequency)
   End Sub

@@ -1,0 +1,102 @@
+Option Strict Off
+Option Explicit On
+
+''' <summary>
+''' The main window: the 3D area, the on-screen labels and the loop timer. Mouse, wheel, resize
+''' and keys go to the DirectX module; Form2 sends its unused keys here too.
+''' </summary>
+Public Class Form1
+
+    Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' Settings first, so the device, the scene and the window mode come from the INI.
+        Load_INI()
+        f_NearPlane = 0.1F
+        ' Beyond the sky quads at 9999 units.
+        f_FarPlane = 20000.0F
+        SetFullScreen()
+        Application_Init()
+        ' Form2's handlers react to user edits only from here on.
+        EventsAreEnabled = True
+    End Sub
+
+    Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        Application_Closing = True
+        Application_Close()
+        Save_INI()
+    End Sub
+
+    Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
+        ExecFromTimer()
+    End Sub
+
+    Private Sub Form1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+        DX_MouseDown(e)
+    End Sub
+
+    Private Sub Form1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
+        DX_MouseMove(e)
+    End Sub
+
+    Private Sub Form1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
+        DX_MouseUp()
+    End Sub
+
+    Private Sub Form1_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseWheel
+        DX_MouseWheel(e.Delta)
+    End Sub
+
+    Private Sub Form1_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
+        DX_Resize(Me)
+    End Sub
+
+    ''' <summary>
+    ''' The keys listed in Form2's help text. Arrows, Shift, Ctrl and PageUp/PageDown are polled by
+    ''' the camera and vehicle code instead.
+    ''' </summary>
+    Friend Sub Form1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+        Select Case e.KeyCode
+            Case Keys.H, Keys.F1
+                ' Filling the settings window is not a user edit.
+                EventsAreEnabled = False
+                Form2.Show()
+                Form2.DisplayDebugParams()
+                EventsAreEnabled = True
+            Case Keys.F
+                DEBUG_RunInWindow = Not DEBUG_RunInWindow
+                SetFullScreen()
+                Save_INI()
+            Case Keys.Escape
+                If Not DEBUG_RunInWindow Then
+                    DEBUG_RunInWindow = True
+                    SetFullScreen()
+                    Save_INI()
+                End If
+            Case Keys.Q
+                DX_ToggleQuality()
+            Case Keys.S
+                DX_ToggleShadows()
+            Case Keys.M
+                DX_ToggleViewFinalMap()
+            Case Keys.C
+                DX_ChangeControlType()
+            Case Keys.L
+                If e.Shift Then DX_ChangeLens(-100) Else DX_ChangeLens(100)
+            Case Keys.P
+                Bullet_Paused = Not Bullet_Paused
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' Full screen or a window, as DEBUG_RunInWindow says.
+    ''' </summary>
+    Friend Sub SetFullScreen()
+        If DEBUG_RunInWindow Then
+            FormBorderStyle = Windows.Forms.FormBorderStyle.Sizable
+            WindowState = FormWindowState.Normal
+        Else
+            FormBorderStyle = Windows.Forms.FormBorderStyle.None
+            WindowState = FormWindowState.Maximized
+        End If
+    End Sub
+
+End Class
