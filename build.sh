@@ -13,5 +13,10 @@ if [ "$1" = "test" ]; then
     cd tests/bin/Release
     run="mono nunit3-console.exe BraviMex.Tests.dll --inprocess --noheader"
     export MONO_IOMAP=all
+    set +e
     if [ -z "$DISPLAY" ]; then xvfb-run -a -s "-screen 0 1024x768x24" $run; else $run; fi
+    rc=$?
+    count() { grep -o -m1 "$1=\"[0-9]*\"" TestResult.xml | grep -o "[0-9]*"; }
+    echo "$(count passed) passed, $(count failed) failed"
+    exit $rc
 fi

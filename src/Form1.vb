@@ -60,6 +60,10 @@ Public Class Form1
                 EventsAreEnabled = False
                 Form2.Show()
                 Form2.DisplayDebugParams()
+                Form2.txt_SlotDir.NumericValueInteger = SlotDir
+                Form2.txt_SlotUp.NumericValueInteger = SlotUp
+                Form2.txt_SlotLbutton.NumericValueInteger = SlotLbutton
+                Form2.txt_SlotRbutton.NumericValueInteger = SlotRbutton
                 EventsAreEnabled = True
             Case Keys.F
                 DEBUG_RunInWindow = Not DEBUG_RunInWindow
@@ -83,6 +87,14 @@ Public Class Form1
                 If e.Shift Then DX_ChangeLens(-100) Else DX_ChangeLens(100)
             Case Keys.P
                 Bullet_Paused = Not Bullet_Paused
+            Case Keys.D0 To Keys.D9
+                ' Scene selection (Form2's second help box): a number picks the scene in the
+                ' group, Ctrl+number the group. Digits typed in Form2's fields are not for this.
+                If sender IsNot Me Then Exit Sub
+                Dim n As Integer = e.KeyCode - Keys.D0
+                If e.Control Then App_CurrentScene = n * 10 + App_CurrentScene Mod 10 Else App_CurrentScene = App_CurrentScene - App_CurrentScene Mod 10 + n
+                App_StartScene()
+                Save_INI()
         End Select
     End Sub
 

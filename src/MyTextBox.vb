@@ -10,7 +10,8 @@ Imports System.Windows.Forms
 ''' to RoundingStep when that is above 0) and shown with Decimals digits in the current culture.
 ''' Typing changes it as soon as the text reads as a number; text that does not read keeps the
 ''' last good value, and leaving the box (or Enter) writes that value back. Up / Down step by
-''' ArrowsIncrement, the mouse wheel by Increment a notch. The back colour turns to
+''' ArrowsIncrement, the mouse wheel by Increment a notch; a step finer than the shown digits is
+''' kept in the value and still raises TextChanged. The back colour turns to
 ''' BackColor_Over while the mouse is over; a disabled box shows its back colour moved by
 ''' DimFactorGray. The parent draws a frame of RectangleColor / RectangleStyle around the box and
 ''' a ShadowColor shadow below and to the right.

@@ -1,0 +1,268 @@
+Imports Microsoft.DirectX.Direct3D
+
+Namespace Global.BraviMex.Tests
+
+    ''' <summary>
+    ''' One test a job, through the program as its start joins it. They share the one running
+    ''' program, so they run in order and the window closes last.
+    ''' </summary>
+    <TestFixture, NonParallelizable>
+    Public Class JobTests
+
+        <Test, Order(1)>
+        Public Sub Start_OpensSceneAndRunsTheLoop()
+            System.IO.File.Delete(Module_SaveLoad.INI_FileName)
+            Dim f As Form1 = MainForm()
+            Assert.That(DirectX.DX_Device, [Is].Not.Null)
+            Assert.That(App.App_CurrentScene, [Is].EqualTo(15))
+            Assert.That(App.Objects_3D.Length, [Is].GreaterThan(10))
+            Assert.That(Bullet.Bullet_GetNumObjects(), [Is].EqualTo(App.Objects_3D.Length))
+            DirectX.DEBUG_ViewMainParams = True
+            RunFrames(5)
+            Assert.That(f.lbl_objects.Visible, [Is].True)
+            Assert.That(f.lbl_objects.Text.Trim, [Is].EqualTo("Objects " & App.Objects_3D.Length))
+            Assert.That(f.lbl_Fps.Text, Does.Contain("Fps"))
+            Assert.That(f.Label99.Text, [Is].Not.Empty)
+        End Sub
+
+        <Test, Order(2)>
+        Public Sub Scenes_EveryNumberBuildsFromIndexZeroAndSteps()
+            For scene As Integer = 0 To 99
+                StartScene(scene)
+                Assert.That(App.Objects_3D.Length, [Is].GreaterThan(0), "scene " & scene)
+                Assert.That(App.Objects_3D(0).BulletIndex, [Is].EqualTo(0), "scene " & scene)
+                RunFrames(3)
+                For i As Integer = 0 To App.Objects_3D.Length - 1
+                    Assert.That(Single.IsNaN(App.Objects_3D(i).MeshX.mtx.M41), [Is].False, "scene " & scene)
+                Next
+            Next
+        End Sub
+
+        <Test, Order(3)>
+        Public Sub Scene15_BodiesComeToRestAboveTheGround()
+            StartScene(15)
+            RunFrames(60)
+            Dim before(App.Objects_3D.Length - 1) As Vector3
+            For i As Integer = 0 To before.Length - 1
+                before(i) = BodyPosition(i)
+            Next
+            RunFrames(15)
+            For i As Integer = 0 To before.Length - 1
+                If Not App.Objects_3D(i).IsMovingObject Or (i >= App.ShootSpheres_First And i <= App.ShootSpheres_Last) Then Continue For
+                Dim p As Vector3 = BodyPosition(i)
+                Assert.That((p - before(i)).Length, [Is].LessThan(0.05), "body " & i)
+                Assert.That(p.Y, [Is].GreaterThan(-0.1), "body " & i)
+            Next
+        End Sub
+
+        <Test, Order(4)>
+        Public Sub Camera_WheelLensAndArrowKeys()
+            StartScene(15)
+            MainForm().Activate()
+            RunFrames(1)
+            DirectX.DX_UpdateCameraParams()
+            Dim pos As Vector3 = DirectX.Camera.Pos
+            Dim dir As Vector3 = DirectX.Camera.Dir
+            DirectX.DX_MouseWheel(120)
+            DirectX.DX_UpdateCameraParams()
+            Assert.That(Vector3.Dot(DirectX.Camera.Pos - pos, dir), [Is].EqualTo(2.4).Within(0.01))
+
+            DirectX.DX_ChangeLens(-10000)
+            Assert.That(DirectX.Camera.Lens, [Is].EqualTo(25))
+
+            pos = DirectX.Camera.Pos
+            HoldKey("Up", 5)
+            DirectX.DX_UpdateCameraParams()
+            Assert.That(Vector3.Dot(DirectX.Camera.Pos - pos, dir), [Is].GreaterThan(1))
+            pos = DirectX.Camera.Pos
+            RunFrames(3)
+            DirectX.DX_UpdateCameraParams()
+            Assert.That((DirectX.Camera.Pos - pos).Length, [Is].LessThan(0.001), "released")
+        End Sub
+
+        ' The form pixel under which a body's centre is drawn.
+        Private Function ScreenPointOf(ByVal objIndex As Integer) As Drawing.Point
+            DirectX.DX_UpdateCameraParams()
+            Dim v As Vector3 = Vector3.Project(BodyPosition(objIndex), DirectX.DX_Device.Viewport, DirectX.mtx_CameraProj, DirectX.mtx_CameraView, Matrix.Identity)
+            Dim f As Form1 = MainForm()
+            Return New Drawing.Point(CInt(v.X * f.DisplayRectangle.Width / DirectX.DX_Device.Viewport.Width), CInt(v.Y * f.DisplayRectangle.Height / DirectX.DX_Device.Viewport.Height))
+        End Function
+
+        <Test, Order(5)>
+        Public Sub PickAndDrag_LeftButtonMovesTheBodyUnderTheCursor()
+            StartScene(15)
+            RunFrames(30)
+            Dim target As Integer = -1
+            For i As Integer = 0 To App.Objects_3D.Length - 1
+                If App.Objects_3D(i).IsMovingObject And App.Objects_3D(i).ObjType = Bullet.ObjTypes.BOX Then target = i
+            Next
+            Dim p As Drawing.Point = ScreenPointOf(target)
+            DirectX.DX_MouseDown(New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0))
+            Assert.That(DirectX.DX_EditingObject_DxObjectIndex, [Is].EqualTo(target))
+            Dim start As Vector3 = BodyPosition(target)
+            DirectX.DX_MouseMove(New MouseEventArgs(MouseButtons.Left, 0, p.X, p.Y - 60, 0))
+            RunFrames(20)
+            DirectX.DX_MouseUp()
+            Assert.That(BodyPosition(target).Y - start.Y, [Is].GreaterThan(0.5))
+        End Sub
+
+        <Test, Order(6)>
+        Public Sub Shoot_RightButtonSendsTheNextSphereToTheCursor()
+            StartScene(15)
+            RunFrames(2)
+            Dim f As Form1 = MainForm()
+            Dim sphere As Integer = App.ShootSpheres_First
+            DirectX.DX_MouseDown(New MouseEventArgs(MouseButtons.Right, 1, f.DisplayRectangle.Width \ 2, f.DisplayRectangle.Height \ 2, 0))
+            DirectX.DX_MouseUp()
+            DirectX.DX_UpdateCameraParams()
+            Dim start As Vector3 = DirectX.Camera.Pos
+            Dim dir As Vector3 = DirectX.Camera.Dir
+            RunFrames(3)
+            Dim moved As Vector3 = BodyPosition(sphere) - start
+            Assert.That(moved.Length, [Is].GreaterThan(2))
+            Assert.That(Vector3.Dot(Vector3.Normalize(moved), dir), [Is].GreaterThan(0.95))
+        End Sub
+
+        Private Function MasterCarScene() As Integer
+            For Each scene As Integer In {11, 12, 13, 14, 16, 17, 21, 22, 23, 93}
+                StartScene(scene)
+                If App.VehicleActive >= 0 Then Return scene
+            Next
+            Assert.Fail("no scene with a master car")
+            Return -1
+        End Function
+
+        <Test, Order(7)>
+        Public Sub Vehicles_ControlTypesCycleAndTheCarDrivesWithTheArrows()
+            MasterCarScene()
+            RunFrames(30)
+            DirectX.DX_ChangeControlType()
+            Assert.That(DirectX.ControlType, [Is].EqualTo(DirectX.ControlTypes.MoveVehicleWithInternalCamera))
+            DirectX.DX_ChangeControlType()
+            Assert.That(DirectX.ControlType, [Is].EqualTo(DirectX.ControlTypes.MoveVehicle))
+            MainForm().Activate()
+            Dim start As Vector3 = BodyPosition(App.VehicleActive)
+            HoldKey("Up", 45)
+            Assert.That((BodyPosition(App.VehicleActive) - start).Length, [Is].GreaterThan(1))
+            DirectX.DX_ChangeControlType()
+            Assert.That(DirectX.ControlType, [Is].EqualTo(DirectX.ControlTypes.MoveCamera))
+        End Sub
+
+        <Test, Order(8)>
+        Public Sub InputSlots_SlotValuesDriveTheCarAndMinusOneLeavesIt()
+            MasterCarScene()
+            RunFrames(30)
+            DirectX.ControlType = DirectX.ControlTypes.MoveVehicle
+            MainForm().Activate()
+            Dim writer As New IO.FileStream(Pribevel.Slots.SlotsFileName(), IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
+            writer.SetLength(Pribevel.Slots.SlotCount * 4)
+            writer.Position = 7 * 4
+            writer.Write(BitConverter.GetBytes(0.0F), 0, 4)
+            writer.Flush()
+            writer.Close()
+            App.SlotUp = -1
+            Dim start As Vector3 = BodyPosition(App.VehicleActive)
+            RunFrames(30)
+            Assert.That((BodyPosition(App.VehicleActive) - start).Length, [Is].LessThan(0.3), "slot -1")
+            App.SlotUp = 7
+            RunFrames(45)
+            App.SlotUp = -1
+            Assert.That((BodyPosition(App.VehicleActive) - start).Length, [Is].GreaterThan(1), "slot 7")
+        End Sub
+
+        <Test, Order(9)>
+        Public Sub Keys_TogglesOfTheMainWindowApplyAndSave()
+            StartScene(15)
+            Dim f As Form1 = MainForm()
+            Dim shadowsOff As Boolean = DirectX.DEBUG_DisableShadows
+            f.Form1_KeyDown(f, New KeyEventArgs(Keys.S))
+            Assert.That(DirectX.DEBUG_DisableShadows, [Is].EqualTo(Not shadowsOff))
+            Assert.That(IO.File.ReadAllText(Module_SaveLoad.INI_FileName), Does.Contain("DEBUG_DisableShadows=" & (Not shadowsOff).ToString))
+            f.Form1_KeyDown(f, New KeyEventArgs(Keys.S))
+
+            f.Form1_KeyDown(f, New KeyEventArgs(Keys.P))
+            Assert.That(Bullet.Bullet_Paused, [Is].True)
+            Dim p As Vector3 = BodyPosition(App.Objects_3D.Length \ 2)
+            RunFrames(3)
+            Assert.That(BodyPosition(App.Objects_3D.Length \ 2), [Is].EqualTo(p))
+            f.Form1_KeyDown(f, New KeyEventArgs(Keys.P))
+
+            Dim quality As Boolean = DirectX.DEBUG_HiQuality
+            f.Form1_KeyDown(f, New KeyEventArgs(Keys.Q))
+            Assert.That(DirectX.DEBUG_HiQuality, [Is].EqualTo(Not quality))
+
+            DirectX.DEBUG_RunInWindow = True
+            f.Form1_KeyDown(f, New KeyEventArgs(Keys.F))
+            Assert.That(f.FormBorderStyle, [Is].EqualTo(FormBorderStyle.None))
+            f.Form1_KeyDown(f, New KeyEventArgs(Keys.Escape))
+            Assert.That(f.FormBorderStyle, [Is].EqualTo(FormBorderStyle.Sizable))
+
+            f.Form1_KeyDown(f, New KeyEventArgs(Keys.H))
+            Assert.That(Global.BraviMex.My.MyProject.Forms.Form2.Visible, [Is].True)
+        End Sub
+
+        <Test, Order(10)>
+        Public Sub SettingsWindow_ChangesApplyAtOnceAndAreSaved()
+            MainForm().Form1_KeyDown(MainForm(), New KeyEventArgs(Keys.H))
+            Dim f2 As Form2 = Global.BraviMex.My.MyProject.Forms.Form2
+            f2.txt_Shadow_Bias.Text = "0.02"
+            Assert.That(DirectX_Effects.SHAD_Bias, [Is].EqualTo(0.02F).Within(0.0001))
+            f2.txt_Shadow_Bias.Text = "abc"
+            Assert.That(Single.IsNaN(DirectX_Effects.SHAD_Bias), [Is].False)
+            f2.cmb_SceneGroup.SelectedIndex = 3
+            f2.cmb_SceneNumber.SelectedIndex = 1
+            Assert.That(App.App_CurrentScene, [Is].EqualTo(31))
+            Assert.That(App.Objects_3D.Any(Function(o) o.ObjType = Bullet.ObjTypes.SOFT_OBJECT), [Is].True)
+            Module_SaveLoad.Save_INI()
+            App.App_CurrentScene = 15
+            Module_SaveLoad.Load_INI()
+            Assert.That(App.App_CurrentScene, [Is].EqualTo(31))
+        End Sub
+
+        <Test, Order(11)>
+        Public Sub Sounds_AnImpactStartsABuffer()
+            StartScene(15)
+            RunFrames(2)
+            Dim box As Integer = Array.FindIndex(App.Objects_3D, Function(o) o.SoundType = Sounds.SoundTypes.Box)
+            App.Objects_3D(box).GlobalAcc = New Vector3(0, 100, 0)
+            Sounds.PlayObjectSound(box)
+            Dim q() As Microsoft.DirectX.DirectSound.SecondaryBuffer = PrivateField(GetType(Sounds), "q")
+            Assert.That(q.Any(Function(b) b IsNot Nothing AndAlso b.Status.Playing), [Is].True)
+            Sounds.Sounds_StopAllSounds()
+            DirectX.DEBUG_DisableSounds = True
+            Sounds.PlayObjectSound(box)
+            DirectX.DEBUG_DisableSounds = False
+            Assert.That(q.Any(Function(b) b IsNot Nothing AndAlso b.Status.Playing), [Is].False)
+        End Sub
+
+        <Test, Order(12)>
+        Public Sub Shadows_EveryFilterBuildsAndTheLightMatrixStaysFinite()
+            StartScene(15)
+            DirectX.DEBUG_DisableShadows = False
+            For filter As Integer = -6 To 9
+                DirectX_Effects.SHAD_FilterType = filter
+                DirectX_Effects.Effects_Init(True)
+                Assert.That(DirectX.DEBUG_DisableShadows, [Is].False, "filter " & filter)
+                RunFrames(1)
+                DirectX.DX_MouseWheel(-200)
+                Dim m As Matrix = PrivateField(GetType(DirectX_Effects), "mtx_LightViewProj")
+                For Each v As Single In {m.M11, m.M12, m.M22, m.M33, m.M41, m.M42, m.M43, m.M44}
+                    Assert.That(Single.IsNaN(v) Or Single.IsInfinity(v), [Is].False, "filter " & filter)
+                Next
+            Next
+        End Sub
+
+        <Test, Order(13)>
+        Public Sub Close_StopsEverythingAndSavesTheSettings()
+            Dim f As Form1 = MainForm()
+            DirectX.DEVICE_Multisamples = 2
+            f.Close()
+            Application.DoEvents()
+            Assert.That(DirectX.DX_Device, [Is].Null)
+            Assert.That(App.Objects_3D, [Is].Empty)
+            Assert.That(IO.File.ReadAllText(Module_SaveLoad.INI_FileName), Does.Contain("DEVICE_Multisamples=2"))
+        End Sub
+
+    End Class
+
+End Namespace
