@@ -15,6 +15,8 @@ Public Class Form1
         f_FarPlane = 20000.0F
         SetFullScreen()
         Application_Init()
+        ' The main window takes the keys back when the settings window hides.
+        AddHandler Form2.VisibleChanged, Sub() If Not Form2.Visible And Not Application_Closing Then Focus()
         ' Form2's handlers react to user edits only from here on.
         EventsAreEnabled = True
     End Sub
@@ -26,7 +28,11 @@ Public Class Form1
     End Sub
 
     Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
+        ' Restarted after the frame, so the 1 ms timer is not due again at once and the input
+        ' waiting in the queue is handled between frames.
+        Timer1.Stop()
         ExecFromTimer()
+        If Not Application_Closing Then Timer1.Start()
     End Sub
 
     Private Sub Form1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
@@ -90,7 +96,7 @@ Public Class Form1
             Case Keys.D0 To Keys.D9
                 ' Scene selection (Form2's second help box): a number picks the scene in the
                 ' group, Ctrl+number the group. Digits typed in Form2's fields are not for this.
-                If sender IsNot Me Then Exit Sub
+                If sender IsNot Me And Form2.Visible Then Exit Sub
                 Dim n As Integer = e.KeyCode - Keys.D0
                 If e.Control Then App_CurrentScene = n * 10 + App_CurrentScene Mod 10 Else App_CurrentScene = App_CurrentScene - App_CurrentScene Mod 10 + n
                 App_StartScene()

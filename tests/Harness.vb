@@ -13,10 +13,10 @@ Namespace Global.BraviMex.Tests
 
         Friend Function MainForm() As Form1
             Dim f As Form1 = Global.BraviMex.My.MyProject.Forms.Form1
-            If Not f.Visible Then
-                f.Show()
-                Application.DoEvents()
-            End If
+            If Not f.Visible Then f.Show()
+            ' The tests turn the loop themselves: with its 1 ms timer always due, DoEvents would
+            ' not come back.
+            f.Timer1.Stop()
             Return f
         End Function
 
@@ -25,6 +25,7 @@ Namespace Global.BraviMex.Tests
         ''' </summary>
         Friend Sub RunFrames(ByVal n As Integer)
             For i As Integer = 1 To n
+                MainForm()
                 Timers.ExecFromTimer()
                 Application.DoEvents()
             Next

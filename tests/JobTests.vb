@@ -58,6 +58,8 @@ Namespace Global.BraviMex.Tests
         <Test, Order(4)>
         Public Sub Camera_WheelLensAndArrowKeys()
             StartScene(15)
+            ' Scene 15 starts driving its car: back to the free camera.
+            DirectX.ControlType = DirectX.ControlTypes.MoveCamera
             MainForm().Activate()
             RunFrames(1)
             DirectX.DX_UpdateCameraParams()
@@ -100,7 +102,7 @@ Namespace Global.BraviMex.Tests
             DirectX.DX_MouseDown(New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0))
             Assert.That(DirectX.DX_EditingObject_DxObjectIndex, [Is].EqualTo(target))
             Dim start As Vector3 = BodyPosition(target)
-            DirectX.DX_MouseMove(New MouseEventArgs(MouseButtons.Left, 0, p.X, p.Y - 60, 0))
+            DirectX.DX_MouseMove(New MouseEventArgs(MouseButtons.Left, 0, p.X, p.Y - 150, 0))
             RunFrames(20)
             DirectX.DX_MouseUp()
             Assert.That(BodyPosition(target).Y - start.Y, [Is].GreaterThan(0.5))
