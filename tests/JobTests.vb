@@ -125,36 +125,37 @@ Namespace Global.BraviMex.Tests
             Assert.That(Vector3.Dot(Vector3.Normalize(moved), dir), [Is].GreaterThan(0.95))
         End Sub
 
-        Private Function MasterCarScene() As Integer
-            For Each scene As Integer In {11, 12, 13, 14, 16, 17, 21, 22, 23, 93}
-                StartScene(scene)
-                If App.VehicleActive >= 0 Then Return scene
-            Next
-            Assert.Fail("no scene with a master car")
-            Return -1
-        End Function
-
         <Test, Order(7)>
         Public Sub Vehicles_ControlTypesCycleAndTheCarDrivesWithTheArrows()
-            MasterCarScene()
+            ' Scene 13 drives its master car on open ground.
+            StartScene(13)
             RunFrames(30)
-            DirectX.DX_ChangeControlType()
-            Assert.That(DirectX.ControlType, [Is].EqualTo(DirectX.ControlTypes.MoveVehicleWithInternalCamera))
-            DirectX.DX_ChangeControlType()
-            Assert.That(DirectX.ControlType, [Is].EqualTo(DirectX.ControlTypes.MoveVehicle))
+            ' The scene starts with the follow camera; C cycles free, internal, follow.
+            Dim cycle() As DirectX.ControlTypes = {DirectX.ControlTypes.MoveCamera, DirectX.ControlTypes.MoveVehicleWithInternalCamera, DirectX.ControlTypes.MoveVehicle}
+            For Each expected As DirectX.ControlTypes In cycle
+                DirectX.DX_ChangeControlType()
+                Assert.That(DirectX.ControlType, [Is].EqualTo(expected))
+            Next
             MainForm().Activate()
             Dim start As Vector3 = BodyPosition(App.VehicleActive)
             HoldKey("Up", 45)
-            Assert.That((BodyPosition(App.VehicleActive) - start).Length, [Is].GreaterThan(1))
-            DirectX.DX_ChangeControlType()
-            Assert.That(DirectX.ControlType, [Is].EqualTo(DirectX.ControlTypes.MoveCamera))
+            Assert.That((BodyPosition(App.VehicleActive) - start).Length, [Is].GreaterThan(5))
+
+            StartScene(14)
+            Assert.That(DirectX.ControlType, [Is].EqualTo(DirectX.ControlTypes.AnimateVehicles))
+            RunFrames(30)
+            Dim cars() As Integer = Enumerable.Range(0, App.Objects_3D.Length).Where(Function(i) App.Objects_3D(i).ObjType = Bullet.ObjTypes.CAR).ToArray()
+            Dim starts() As Vector3 = cars.Select(Function(i) BodyPosition(i)).ToArray()
+            RunFrames(45)
+            For k As Integer = 0 To cars.Length - 1
+                Assert.That((BodyPosition(cars(k)) - starts(k)).Length, [Is].GreaterThan(1), "car " & cars(k))
+            Next
         End Sub
 
         <Test, Order(8)>
         Public Sub InputSlots_SlotValuesDriveTheCarAndMinusOneLeavesIt()
-            MasterCarScene()
+            StartScene(13)
             RunFrames(30)
-            DirectX.ControlType = DirectX.ControlTypes.MoveVehicle
             MainForm().Activate()
             Dim writer As New IO.FileStream(Pribevel.Slots.SlotsFileName(), IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
             writer.SetLength(Pribevel.Slots.SlotCount * 4)
@@ -219,6 +220,24 @@ Namespace Global.BraviMex.Tests
             App.App_CurrentScene = 15
             Module_SaveLoad.Load_INI()
             Assert.That(App.App_CurrentScene, [Is].EqualTo(31))
+
+            ' A new back buffer size reopens the device, the media and the scene.
+            f2.cmb_BackBufferSize.SelectedItem = "800x600"
+            Assert.That(DirectX.DX_Device.Viewport.Width, [Is].EqualTo(800))
+            Assert.That(App.Objects_3D.Length, [Is].GreaterThan(0))
+
+            ' The physics thread steps the world while the loop only reads it back.
+            f2.chk_Multithreaded.Checked = True
+            RunFrames(1)
+            DirectX.DX_ShootObject(400, 300)
+            Dim p As Vector3 = BodyPosition(App.ShootSpheres_First)
+            Threading.Thread.Sleep(300)
+            Assert.That(BodyPosition(App.ShootSpheres_First), [Is].Not.EqualTo(p))
+            f2.chk_Multithreaded.Checked = False
+            RunFrames(1)
+            p = BodyPosition(App.ShootSpheres_First)
+            Threading.Thread.Sleep(300)
+            Assert.That(BodyPosition(App.ShootSpheres_First), [Is].EqualTo(p), "thread stopped")
         End Sub
 
         <Test, Order(11)>
