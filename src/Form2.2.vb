@@ -402,8 +402,12 @@ Partial Public Class Form2
         ' SelectedIndex outside 0 to the item count minus one raises ArgumentOutOfRangeException.
         ' The scene number must therefore decode to a group and a number that both exist in the
         ' lists. For example, 23 gives group index 2 and number index 3.
+        ' Filling the lists is not a choice of the user: with events on, the group alone would
+        ' start another scene (group and the old number) before the number is set.
+        Dim OldEventsAreEnabled As Boolean = EventsAreEnabled : EventsAreEnabled = False
         cmb_SceneGroup.SelectedIndex = App_CurrentScene \ 10
         cmb_SceneNumber.SelectedIndex = App_CurrentScene Mod 10
+        EventsAreEnabled = OldEventsAreEnabled
         ' The label shows the packed scene number, group times ten plus number.
         lbl_SceneNum.Text = App_CurrentScene.ToString
     End Sub

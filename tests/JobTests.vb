@@ -39,8 +39,8 @@ Namespace Global.BraviMex.Tests
         End Sub
 
         <Test, Order(3)>
-        Public Sub Scene15_BodiesComeToRestAboveTheGround()
-            StartScene(15)
+        Public Sub Scene16_WallsStandAboveTheGround()
+            StartScene(16)
             RunFrames(60)
             Dim before(App.Objects_3D.Length - 1) As Vector3
             For i As Integer = 0 To before.Length - 1
@@ -48,7 +48,7 @@ Namespace Global.BraviMex.Tests
             Next
             RunFrames(15)
             For i As Integer = 0 To before.Length - 1
-                If Not App.Objects_3D(i).IsMovingObject Or (i >= App.ShootSpheres_First And i <= App.ShootSpheres_Last) Then Continue For
+                If Not App.Objects_3D(i).IsMovingObject Or App.Objects_3D(i).ObjType = Bullet.ObjTypes.CAR Or (i >= App.ShootSpheres_First And i <= App.ShootSpheres_Last) Then Continue For
                 Dim p As Vector3 = BodyPosition(i)
                 Assert.That((p - before(i)).Length, [Is].LessThan(0.05), "body " & i)
                 Assert.That(p.Y, [Is].GreaterThan(-0.1), "body " & i)

@@ -272,6 +272,20 @@ int addRigidBody(btCollisionShape* shape, float mass, const btTransform& start, 
     btRigidBody::btRigidBodyConstructionInfo ci(mass, nullptr, shape, inertia);
     ci.m_startWorldTransform = start;
     btRigidBody* body = new btRigidBody(ci);
+    if (mass > 0) {
+        // Continuous collision for fast or thin bodies (a leg of a model falling from 10 m, a
+        // shot sphere) so they cannot pass through a thin triangle mesh in one step.
+        btTransform id;
+        id.setIdentity();
+        btVector3 mn, mx;
+        shape->getAabb(id, mn, mx);
+        btVector3 half = (mx - mn) * 0.5f;
+        btScalar r = std::min(half.x(), std::min(half.y(), half.z()));
+        if (r > 0 && std::isfinite(r)) {
+            body->setCcdMotionThreshold(r);
+            body->setCcdSweptSphereRadius(0.9f * r);
+        }
+    }
     int index = (int)w->entries.size();
     body->setUserIndex(index);
     w->world->addRigidBody(body);
@@ -1381,10 +1395,11 @@ BW_EXPORT int Bullet_SoftObj_CreateSoftObject(void* pVertices, void* pIndices, i
     return index;
 }
 
-// A patch of NodeCount_x by NodeCount_z nodes, 2*Size_x by 2*Size_z wide in its XZ plane,
-// turned by yaw/pitch/roll (as D3DX's RotationYawPitchRoll) and moved to Pos. Node
-// iz*NodeCount_x + ix sits at x = -Size_x + 2*Size_x*ix/(NodeCount_x-1), z likewise, the
-// order of the program's flat grid mesh. FixedSides pins, by bit: 1 node (0,0), 2 (last x,0),
+// A patch of NodeCount_x by NodeCount_z nodes, Size_x by Size_z wide in its XZ plane and
+// centred on its origin (the parachute's ropes meet its corners at +-Size/2), turned by
+// yaw/pitch/roll (as D3DX's RotationYawPitchRoll) and moved to Pos. Node iz*NodeCount_x + ix
+// sits at x = Size_x * (ix/(NodeCount_x-1) - 1/2), z likewise: the order of the program's flat
+// grid mesh. FixedSides pins, by bit: 1 node (0,0), 2 (last x,0),
 // 4 (0,last z), 8 (last x,last z), 16 (mid x,0), 32 (0,mid z), 64 (last x,mid z),
 // 128 (mid x,last z), 256 the centre.
 BW_EXPORT int Bullet_SoftObj_CreateCloth(float Size_x, float Size_z, int NodeCount_x, int NodeCount_z,
@@ -1395,10 +1410,11 @@ BW_EXPORT int Bullet_SoftObj_CreateCloth(float Size_x, float Size_z, int NodeCou
     World* w = world();
     int rx = std::max(NodeCount_x, 2), rz = std::max(NodeCount_z, 2);
     btTransform t(btQuaternion(Yaw, Pitch, Roll), btVector3(Pos_x, Pos_y, Pos_z));
-    btVector3 c00 = t * btVector3(-Size_x, 0, -Size_z);
-    btVector3 c10 = t * btVector3(+Size_x, 0, -Size_z);
-    btVector3 c01 = t * btVector3(-Size_x, 0, +Size_z);
-    btVector3 c11 = t * btVector3(+Size_x, 0, +Size_z);
+    const btScalar hx = 0.5f * Size_x, hz = 0.5f * Size_z;
+    btVector3 c00 = t * btVector3(-hx, 0, -hz);
+    btVector3 c10 = t * btVector3(+hx, 0, -hz);
+    btVector3 c01 = t * btVector3(-hx, 0, +hz);
+    btVector3 c11 = t * btVector3(+hx, 0, +hz);
     btSoftBody* sb = btSoftBodyHelpers::CreatePatch(w->world->getWorldInfo(), c00, c10, c01, c11, rx,
                                                     rz, 0, true);
     auto idx = [rx](int ix, int iz) { return iz * rx + ix; };
