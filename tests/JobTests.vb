@@ -211,7 +211,7 @@ Namespace Global.BraviMex.Tests
             f2.txt_Shadow_Bias.Text = "0.02"
             Assert.That(DirectX_Effects.SHAD_Bias, [Is].EqualTo(0.02F).Within(0.0001))
             f2.txt_Shadow_Bias.Text = "abc"
-            Assert.That(Single.IsNaN(DirectX_Effects.SHAD_Bias), [Is].False)
+            Assert.That(DirectX_Effects.SHAD_Bias, [Is].EqualTo(0.02F).Within(0.0001), "text keeps the last number")
             f2.cmb_SceneGroup.SelectedIndex = 3
             f2.cmb_SceneNumber.SelectedIndex = 1
             Assert.That(App.App_CurrentScene, [Is].EqualTo(31))
@@ -220,6 +220,17 @@ Namespace Global.BraviMex.Tests
             App.App_CurrentScene = 15
             Module_SaveLoad.Load_INI()
             Assert.That(App.App_CurrentScene, [Is].EqualTo(31))
+
+            ' A preset button, clicked as a user clicks it, applies its values to the field too.
+            Dim b As MyButton = f2.btn_ShadowDefaultsFast
+            Dim pt As Drawing.Point = b.PointToScreen(New Drawing.Point(b.Width \ 2, b.Height \ 2))
+            Process.Start("xdotool", "mousemove " & pt.X & " " & pt.Y & " click 1").WaitForExit()
+            For i As Integer = 1 To 20
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            Next
+            Assert.That(DirectX_Effects.SHAD_FilterGain, [Is].EqualTo(2.5F))
+            Assert.That(f2.txt_Shadow_FilterGain.NumericValue, [Is].EqualTo(2.5).Within(0.001))
 
             ' A new back buffer size reopens the device, the media and the scene.
             f2.cmb_BackBufferSize.SelectedItem = "800x600"
