@@ -36,6 +36,18 @@ Namespace Global.BraviMex.Tests
                     Assert.That(Single.IsNaN(App.Objects_3D(i).MeshX.mtx.M41), [Is].False, "scene " & scene)
                 Next
             Next
+
+            ' Every Mesh block of a multi-mesh file is a body of its own: the castle's stand until
+            ' hit, the spider's fall.
+            For Each pair As String() In {New String() {"92", "Media\xFiles\Castle\Castle_150.x"}, New String() {"95", "ExtraMedia\anim_ragno OK.x"}}
+                StartScene(CInt(pair(0)))
+                Dim pieces As Integer = Text.RegularExpressions.Regex.Matches(IO.File.ReadAllText(pair(1)), "^\s*Mesh[ {]", Text.RegularExpressions.RegexOptions.Multiline).Count
+                Dim bodies() As Integer = Enumerable.Range(0, App.Objects_3D.Length).Where(Function(i) App.Objects_3D(i).IsMovingObject And (App.Objects_3D(i).DrawType = Bullet.DrawTypes.CASTLE Or App.Objects_3D(i).DrawType = Bullet.DrawTypes.GENERIC)).ToArray()
+                Assert.That(bodies.Length, [Is].EqualTo(pieces), "scene " & pair(0))
+                Dim y As Single = BodyPosition(bodies(0)).Y
+                RunFrames(10)
+                Assert.That(BodyPosition(bodies(0)).Y < y - 0.1, [Is].EqualTo(pair(0) = "95"), "scene " & pair(0))
+            Next
         End Sub
 
         <Test, Order(3)>
