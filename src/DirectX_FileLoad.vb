@@ -88,13 +88,9 @@ Module DirectX_FileLoad
             ' Centre the piece on its bounding box, so that its box shape and its drawing
             ' coincide, and move the offset into the matrix.
             Dim pv() As CustomVertex.PositionNormalTextured = pieceVertices.ToArray()
-            Dim lo As New Vector3(pv(0).X, pv(0).Y, pv(0).Z)
-            Dim hi As Vector3 = lo
-            For i As Integer = 1 To pv.Length - 1
-                lo = New Vector3(Math.Min(lo.X, pv(i).X), Math.Min(lo.Y, pv(i).Y), Math.Min(lo.Z, pv(i).Z))
-                hi = New Vector3(Math.Max(hi.X, pv(i).X), Math.Max(hi.Y, pv(i).Y), Math.Max(hi.Z, pv(i).Z))
-            Next
-            Dim center As Vector3 = (lo + hi) * 0.5F
+            Dim box As BoundingBox
+            box.Init(Array.ConvertAll(pv, Function(v) New Vector3(v.X, v.Y, v.Z)))
+            Dim center As Vector3 = box.Centroid()
             For i As Integer = 0 To pv.Length - 1
                 pv(i).X -= center.X
                 pv(i).Y -= center.Y

@@ -12,9 +12,9 @@ Imports DX3D = Microsoft.DirectX.Direct3D
 Module Functions
 
     ''' <summary>
-    ''' Degrees to radians, as KRAD in DirectX.vb.
+    ''' Degrees to radians: the name the drawing code uses for KRAD.
     ''' </summary>
-    Friend Const Deg2Rad As Single = CSng(System.Math.PI / 180.0)
+    Friend Const Deg2Rad As Single = KRAD
 
 
     '----------------------------------------------------------------------------------------------

@@ -14,8 +14,7 @@ Namespace Global.BraviMex.Tests
         Friend Function MainForm() As Form1
             Dim f As Form1 = Global.BraviMex.My.MyProject.Forms.Form1
             If Not f.Visible Then f.Show()
-            ' The tests turn the loop themselves: with its 1 ms timer always due, DoEvents would
-            ' not come back.
+            ' The tests turn the loop themselves, so no tick runs extra frames inside DoEvents.
             f.Timer1.Stop()
             Return f
         End Function
@@ -47,6 +46,17 @@ Namespace Global.BraviMex.Tests
         Friend Function PrivateField(ByVal moduleType As Type, ByVal name As String) As Object
             Return moduleType.GetField(name, BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing)
         End Function
+
+        ''' <summary>
+        ''' Plays the other program: writes a value into an input slot.
+        ''' </summary>
+        Friend Sub WriteSlot(ByVal slot As Integer, ByVal value As Single)
+            Using writer As New IO.FileStream(Pribevel.Slots.SlotsFileName(), IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
+                writer.SetLength(Pribevel.Slots.SlotCount * 4)
+                writer.Position = slot * 4
+                writer.Write(BitConverter.GetBytes(value), 0, 4)
+            End Using
+        End Sub
 
         ''' <summary>
         ''' Holds a key down in the X server (the window has the focus), runs the loop, releases it.

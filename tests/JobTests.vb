@@ -169,12 +169,7 @@ Namespace Global.BraviMex.Tests
             StartScene(13)
             RunFrames(30)
             MainForm().Activate()
-            Dim writer As New IO.FileStream(Pribevel.Slots.SlotsFileName(), IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
-            writer.SetLength(Pribevel.Slots.SlotCount * 4)
-            writer.Position = 7 * 4
-            writer.Write(BitConverter.GetBytes(0.0F), 0, 4)
-            writer.Flush()
-            writer.Close()
+            WriteSlot(7, 0.0F)
             App.SlotUp = -1
             Dim start As Vector3 = BodyPosition(App.VehicleActive)
             RunFrames(30)

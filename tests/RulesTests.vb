@@ -57,13 +57,9 @@ Namespace Global.BraviMex.Tests
 
         <Test>
         Public Sub Slots_ClampToTheRangeAndReadNaNAsZero()
-            Using writer As New IO.FileStream(Pribevel.Slots.SlotsFileName(), IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
-                writer.SetLength(Pribevel.Slots.SlotCount * 4)
-                For Each pair As Single() In {New Single() {3, Single.NaN}, New Single() {4, 2500}, New Single() {5, 640}}
-                    writer.Position = CInt(pair(0)) * 4
-                    writer.Write(BitConverter.GetBytes(pair(1)), 0, 4)
-                Next
-            End Using
+            WriteSlot(3, Single.NaN)
+            WriteSlot(4, 2500)
+            WriteSlot(5, 640)
             Assert.That(Pribevel.Slots.ReadSlot_NoNan_0_1000(3), [Is].EqualTo(0))
             Assert.That(Pribevel.Slots.ReadSlot_NoNan_0_1000(4), [Is].EqualTo(1000))
             Assert.That(Pribevel.Slots.ReadSlot_NoNan_0_1000(5), [Is].EqualTo(640))
