@@ -31,8 +31,32 @@ Public Class Form1
         ' Restarted after the frame, so the 1 ms timer is not due again at once and the input
         ' waiting in the queue is handled between frames.
         Timer1.Stop()
+        If Focused Then
+            SlotMouseButton(SlotLbutton, MouseButtons.Left, 0)
+            SlotMouseButton(SlotRbutton, MouseButtons.Right, 1)
+        End If
         ExecFromTimer()
         If Not Application_Closing Then Timer1.Start()
+    End Sub
+
+    Private SlotButtonDown(1) As Boolean
+    ''' <summary>
+    ''' An input slot above 500 holds the mouse button down at the cursor: rising past 500 presses
+    ''' it, while held it moves with the cursor, falling back releases it. -1 reads no slot.
+    ''' </summary>
+    Private Sub SlotMouseButton(ByVal slot As Integer, ByVal button As MouseButtons, ByVal n As Integer)
+        If slot < 0 Then Return
+        Dim p As Point = PointToClient(Cursor.Position)
+        Dim e As New MouseEventArgs(button, 0, p.X, p.Y, 0)
+        Dim down As Boolean = Pribevel.Slots.ReadSlot_NoNan_0_1000(slot) > 500
+        If down And Not SlotButtonDown(n) Then
+            DX_MouseDown(e)
+        ElseIf down Then
+            DX_MouseMove(e)
+        ElseIf SlotButtonDown(n) Then
+            DX_MouseUp()
+        End If
+        SlotButtonDown(n) = down
     End Sub
 
     Private Sub Form1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
@@ -102,6 +126,12 @@ Public Class Form1
                 App_StartScene()
                 Save_INI()
         End Select
+        ' The settings window shows what the key changed, so its next click keeps it.
+        If Form2.Visible Then
+            EventsAreEnabled = False
+            Form2.DisplayDebugParams()
+            EventsAreEnabled = True
+        End If
     End Sub
 
     ''' <summary>

@@ -178,6 +178,28 @@ Namespace Global.BraviMex.Tests
             RunFrames(45)
             App.SlotUp = -1
             Assert.That((BodyPosition(App.VehicleActive) - start).Length, [Is].GreaterThan(1), "slot 7")
+
+            ' The Rbutton slot shoots through the main window's own ticks; -1 reads no slot.
+            Dim f As Form1 = MainForm()
+            Dim parked() As Vector3 = Enumerable.Range(App.ShootSpheres_First, App.ShootSpheres_Last - App.ShootSpheres_First + 1).Select(Function(i) BodyPosition(i)).ToArray()
+            Dim shot = Function() Enumerable.Range(0, parked.Length).Any(Function(k) (BodyPosition(App.ShootSpheres_First + k) - parked(k)).Length > 1)
+            Dim ticks = Sub()
+                            f.Timer1.Start()
+                            For i As Integer = 1 To 20
+                                Application.DoEvents()
+                                Threading.Thread.Sleep(10)
+                            Next
+                            f.Timer1.Stop()
+                        End Sub
+            WriteSlot(8, 1000.0F)
+            ticks()
+            Assert.That(shot(), [Is].False, "Rbutton slot -1")
+            App.SlotRbutton = 8
+            ticks()
+            WriteSlot(8, 0.0F)
+            ticks()
+            App.SlotRbutton = -1
+            Assert.That(shot(), [Is].True, "Rbutton slot 8")
         End Sub
 
         <Test, Order(9)>
@@ -209,6 +231,15 @@ Namespace Global.BraviMex.Tests
 
             f.Form1_KeyDown(f, New KeyEventArgs(Keys.H))
             Assert.That(Global.BraviMex.My.MyProject.Forms.Form2.Visible, [Is].True)
+
+            ' A key with the settings window open shows in its box, so a click on another box keeps it.
+            Dim f2 As Form2 = Global.BraviMex.My.MyProject.Forms.Form2
+            f.Form1_KeyDown(f2, New KeyEventArgs(Keys.S))
+            Assert.That(f2.chk_DisableShadows.Checked, [Is].EqualTo(Not shadowsOff))
+            f2.chk_DisableSounds.Checked = Not f2.chk_DisableSounds.Checked
+            Assert.That(DirectX.DEBUG_DisableShadows, [Is].EqualTo(Not shadowsOff))
+            f2.chk_DisableSounds.Checked = Not f2.chk_DisableSounds.Checked
+            f.Form1_KeyDown(f2, New KeyEventArgs(Keys.S))
         End Sub
 
         <Test, Order(10)>
