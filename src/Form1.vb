@@ -89,7 +89,6 @@ Public Class Form1
                 ' Filling the settings window is not a user edit.
                 EventsAreEnabled = False
                 Form2.Show()
-                Form2.DisplayDebugParams()
                 Form2.txt_SlotDir.NumericValueInteger = SlotDir
                 Form2.txt_SlotUp.NumericValueInteger = SlotUp
                 Form2.txt_SlotLbutton.NumericValueInteger = SlotLbutton
@@ -126,7 +125,8 @@ Public Class Form1
                 App_StartScene()
                 Save_INI()
         End Select
-        ' The settings window shows what the key changed, so its next click keeps it.
+        ' The settings window shows the Debug flags as a key left them (H opens it with them), so
+        ' its next click keeps them.
         If Form2.Visible Then
             EventsAreEnabled = False
             Form2.DisplayDebugParams()
