@@ -157,6 +157,7 @@ Partial Module App
         ' ===============================================================
 
         If scene < 0 Then scene = App_CurrentScene
+        App_CurrentScene = scene
 
         ' Init DirectX (load devices and fonts)
         DX_Open(Form1)
@@ -660,7 +661,7 @@ Partial Module App
                                          Bullet.RopeSides.startSide Or Bullet.RopeSides.endSide, Tex.Rope2, _
                                          30, 0.5, 100, 0.2, 2)
                 ' Then tune params for this object
-                Bullet_SoftObj_TuneParams(LastBtIndex, 0.7, 0.3, 0.01, 0.5, 0.99, 0.99, 0.3, 0.99)
+                Bullet_SoftObj_TuneParams(bodyAcc, 0.7, 0.3, 0.01, 0.5, 0.99, 0.99, 0.3, 0.99)
 
                 ' Get the rope node used for attaching the butterfly on the rope
                 Dim rp As Vector3 = Bullet_SoftObj_GetNodePosition(bodyAcc, 7)
@@ -2954,8 +2955,9 @@ Partial Module App
 
     Private Function App_CreateCastle(m As Matrix) As Integer
         ' Only the first call loads the castle mesh; later calls reuse it. The collision shape
-        ' always uses this call's m.
+        ' and the drawing always use this call's m.
         If ExMeshes.Castle.msh Is Nothing Then LoadExtendedMesh(ExMeshes.Castle, "Castle\Castle_SingleMesh.x", m)
+        ExMeshes.Castle.mtx = m
         LastBtIndex = Bullet_CreateObjectFromMesh(ExMeshes.Castle.msh, m, Bullet.CollisionShapeTypes.TRIANGLE_MESH_SHAPE, 0, 0.05, True)
         Bullet_Object_SetRestitution(LastBtIndex, 0.5)
         Bullet_Object_SetFriction(LastBtIndex, 1)
@@ -2977,7 +2979,7 @@ Partial Module App
         ' ----------------------------------------------
         LastBtIndex = Bullet_CreateObjectFromMesh(extMesh.msh, extMesh.mtx, _
                                                   Bullet.CollisionShapeTypes.BOX, _
-                                                  30.0F, _
+                                                  Mass, _
                                                   0.01, _
                                                   activated)
 
@@ -2989,7 +2991,7 @@ Partial Module App
 
         ' Create the 3D Graphics Object (moving only if it has a mass)
         If Mass > 0 Then
-            ' Mass > 0 only decides whether the entry is registered as moving; the collision
+            ' Mass > 0 also decides whether the entry is registered as moving; the collision
             ' shape is a box fitted to the mesh.
             App_Create3dObject(LastBtIndex, extMesh, drawType, objType, soundType, True, True, True)
         Else

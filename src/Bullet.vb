@@ -110,7 +110,7 @@ Module Bullet
         Dim F As Vector3 = (P1 + P2) * 0.5
 
         ' create the connection point as an invisible small object
-        App_CreateSimpleObject(P2, Functions.VEC3(0.001, 0.001, 0.001), DrawTypes.INVISIBLE, ObjTypes.BOX, Sounds.SoundTypes.NoSound, 1.0, 0.05, True, 0.05, 0.1, 0.5, 0.8)
+        App_CreateSimpleObject(F, Functions.VEC3(0.001, 0.001, 0.001), DrawTypes.INVISIBLE, ObjTypes.BOX, Sounds.SoundTypes.NoSound, 1.0, 0.05, True, 0.05, 0.1, 0.5, 0.8)
 
         ' LastBtIndex is read immediately after the anchor is created, before another creation
         ' call can overwrite it.
@@ -165,6 +165,10 @@ Module Bullet
     ' _____________________________________________________________________
     Friend Sub Bullet_Thread_Start()
         If Bullet_Thread Is Nothing Then
+            ' The flags are reset before the new thread starts, so a Stop that comes before it
+            ' runs waits for it, and a previous Stop's Exit = True does not end it at once.
+            Bullet_Thread_IsStopped = False
+            Bullet_Thread_Exit = False
             Bullet_Thread = New Thread(AddressOf ThreadProc)
             Bullet_Thread.Start()
         End If
@@ -185,11 +189,6 @@ Module Bullet
 
     ' _____________________________________________________________________
     Friend Sub ThreadProc()
-        ' The flags are reset by the new thread itself, so a previous Stop's Exit = True does not
-        ' end it at once.
-        Bullet_Thread_IsStopped = False
-        Bullet_Thread_Exit = False
-
         Dim stopWtch As New BraviMex.Utils_Timers_Precision.PrecisionTimer
         Dim elapsedTime As Single
 

@@ -112,12 +112,13 @@ Module DirectX
     End Sub
 
     Friend Sub DX_ResetDevice()
-        ' Reset fails while the device is still lost, so it is retried until the cooperative level
-        ' reports the device usable again.
+        ' Reset fails while the device is still lost, so it is retried, 100 ms apart, until the
+        ' cooperative level reports the device usable again.
         Do
             Try
                 DX_Device.Reset(New PresentParameters() {Present_Params})
             Catch
+                Thread.Sleep(100)
             End Try
         Loop While Not DX_Device.CheckCooperativeLevel()
 

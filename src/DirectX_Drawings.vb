@@ -1059,6 +1059,7 @@ Module DirectX_Drawings
             For i = 0 To CInt(Obj.MeshX.mat.Length - 1)
                 Obj.MeshX.msh.DrawSubset(CInt(i))
             Next
+            .RenderState.CullMode = Cull.CounterClockwise
         End With
     End Sub
     Private Sub DrawCastleTerrain(ByVal obj As Object_3D)

@@ -203,8 +203,12 @@ Module DirectX_Effects
       Nothing, _
       CompilationErrors)
 
-    ' Save compiled effect to file
-    System.IO.File.WriteAllText(Application.StartupPath & "\SmapFx.htm", SMAP.Disassemble(True))
+    ' Save compiled effect to file; a folder that can't be written to only loses the dump
+    Try
+      System.IO.File.WriteAllText(Application.StartupPath & "\SmapFx.htm", SMAP.Disassemble(True))
+    Catch ex As UnauthorizedAccessException
+    Catch ex As System.IO.IOException
+    End Try
 
     '///////////////////////////////////
     '  initialize effect variables
@@ -306,8 +310,8 @@ Module DirectX_Effects
 
   Friend Sub Effect_SMAP_EndRenderShadow()
 
-    SMAP.End()
     SMAP.EndPass()
+    SMAP.End()
     rt_ShadowMap.RestoreOldRenderTarget()
 
   End Sub
@@ -370,8 +374,8 @@ Module DirectX_Effects
   Friend Sub Effect_SMAP_EndRenderScene()
 
     DEBUG_HiQuality = b_oldQuality
-    SMAP.End()
     SMAP.EndPass()
+    SMAP.End()
 
     rt_ShadowTraspMap.RestoreOldRenderTarget()
 
@@ -445,8 +449,8 @@ Module DirectX_Effects
 
       DX8_RenderFrontQuad(rt_ShadowMap.texture, 0.8, 0.8, 0.19, 0.19)
 
-      .End()
       .EndPass()
+      .End()
 
     End With
 

@@ -12,8 +12,8 @@ Imports Microsoft.DirectX.Direct3D
 Module DirectX_FileLoad
 
     ''' <summary>
-    ''' App_CreateGenericObject gives every body a mass of 30 and only tests this one against 0:
-    ''' above 0 the piece is a moving object, whose matrix follows its body.
+    ''' The mass of every piece's body; App_CreateGenericObject also tests it against 0: above 0
+    ''' the piece is a moving object, whose matrix follows its body.
     ''' </summary>
     Private Const PieceMass As Single = 30.0F
 

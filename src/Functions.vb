@@ -143,6 +143,7 @@ Module Functions
         dc = s.GetGraphics
         dc.Clear(Color.FromArgb(&HFF808080))
         s.ReleaseGraphics()
+        s.Dispose()
         CreateDefaultTexture = t
     End Function
     Friend Function CreateTexture(ByVal w As Integer, ByVal h As Integer, ByVal FillColor As Color, _
@@ -158,6 +159,7 @@ Module Functions
         dc = s.GetGraphics
         dc.Clear(FillColor)
         s.ReleaseGraphics()
+        s.Dispose()
         CreateTexture = t
     End Function
 

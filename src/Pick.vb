@@ -76,8 +76,8 @@ Module Pick
                         dist = infoInter.Dist
 
                         ' CALCULATED HERE FOR BETTER PERFORMANCE AT LOWER FPS
-                        PickedPoint_Global = Camera.Pos + vDir * dist
-                        PickedPoint_Local = Vector3.TransformCoordinate(PickedPoint_Global, Objects_3D(i).MeshX.mtx)
+                        PickedPoint_Global = Vector3.TransformCoordinate(vNear + vDir * dist, Objects_3D(i).MeshX.mtx)
+                        PickedPoint_Local = Vector3.TransformCoordinate(PickedPoint_Global, Matrix.Invert(Objects_3D(i).MeshX.mtx))
 
                     End If
                 End If
@@ -96,8 +96,8 @@ Module Pick
 
         PickedObjIndex = -1
         dist = 1000000000000000000000.0    ' 1e+21f; +inf
-        ' The ray is passed to every mesh's Intersect as given, without applying that object's
-        ' matrix.
+        ' The ray is taken into each mesh's local space through the inverse of that object's
+        ' matrix; Dist, the ray parameter, is the same in both spaces.
         vNear = vOrig
 
         For i As Integer = 0 To UBound(Objects_3D)
@@ -108,7 +108,7 @@ Module Pick
 
                 ' 5: now intersect
                 Dim infoInter As IntersectInformation
-                If .MeshX.msh.Intersect(vNear, vDir, infoInter) Then
+                If .MeshX.msh.Intersect(Vector3.TransformCoordinate(vNear, Matrix.Invert(.MeshX.mtx)), Vector3.TransformNormal(vDir, Matrix.Invert(.MeshX.mtx)), infoInter) Then
                     If infoInter.Dist < dist Then
                         PickedObjIndex = i
                         triFaceid = infoInter.FaceIndex
@@ -116,8 +116,8 @@ Module Pick
                         dist = infoInter.Dist
 
                         ' CALCULATED HERE FOR BETTER PERFORMANCE AT LOWER FPS
-                        PickedPoint_Global = Camera.Pos + vDir * dist
-                        PickedPoint_Local = Vector3.TransformCoordinate(PickedPoint_Global, Objects_3D(i).MeshX.mtx)
+                        PickedPoint_Global = vOrig + vDir * dist
+                        PickedPoint_Local = Vector3.TransformCoordinate(PickedPoint_Global, Matrix.Invert(Objects_3D(i).MeshX.mtx))
 
                     End If
                 End If
@@ -274,7 +274,7 @@ Module Pick
         GetVertsIndexesFromFace(Objects_3D(PickedObjIndex).MeshX.msh, triFaceid, iv0, iv1, iv2)
         Dim w As Single = (1 - a - b)
         If a > w And a > b Then Return iv1
-        If w > a And w > b Then Return iv0
+        If w >= a And w > b Then Return iv0
         Return iv2
     End Function
 

@@ -229,6 +229,8 @@ Module Timers
   Friend Sub StartTimers()
     ' Ticks come as often as possible, and ExecFromTimer paces the cycle itself.
     Form1.Timer1.Interval = 1 ' 1 msec
+    ' The first cycle is measured from here, not from the last cycle before a stop.
+    InitStartTime()
     Form1.Timer1.Start()
   End Sub
 

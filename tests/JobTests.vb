@@ -18,7 +18,10 @@ Namespace Global.BraviMex.Tests
             Assert.That(App.Objects_3D.Length, [Is].GreaterThan(10))
             Assert.That(Bullet.Bullet_GetNumObjects(), [Is].EqualTo(App.Objects_3D.Length))
             DirectX.DEBUG_ViewMainParams = True
-            RunFrames(5)
+            RunFrames(1)
+            ' The first cycle is measured from the start of the timers, not from the clock's zero.
+            Assert.That(CDbl(PrivateField(GetType(Timers), "NewTimeLoop")), [Is].LessThan(5))
+            RunFrames(4)
             Assert.That(f.lbl_objects.Visible, [Is].True)
             Assert.That(f.lbl_objects.Text.Trim, [Is].EqualTo("Objects " & App.Objects_3D.Length))
             Assert.That(f.lbl_Fps.Text, Does.Contain("Fps"))
@@ -48,6 +51,11 @@ Namespace Global.BraviMex.Tests
                 RunFrames(10)
                 Assert.That(BodyPosition(bodies(0)).Y < y - 0.1, [Is].EqualTo(pair(0) = "95"), "scene " & pair(0))
             Next
+
+            ' Scene 98 reuses the castle mesh that scene 91 loaded, and draws it where its shape is.
+            StartScene(98)
+            Dim castle As Integer = Array.FindIndex(App.Objects_3D, Function(o) o.DrawType = Bullet.DrawTypes.CASTLE)
+            Assert.That(App.Objects_3D(castle).MeshX.mtx.M41, [Is].EqualTo(-270).Within(0.01))
         End Sub
 
         <Test, Order(3)>
@@ -113,6 +121,22 @@ Namespace Global.BraviMex.Tests
             Dim p As Drawing.Point = ScreenPointOf(target)
             DirectX.DX_MouseDown(New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0))
             Assert.That(DirectX.DX_EditingObject_DxObjectIndex, [Is].EqualTo(target))
+            ' The picked point lies on the body's surface: in its own space, on its bounding box.
+            Dim onSurface = Sub()
+                                Dim l As Vector3 = Pick.ViewportPick_GetPickedPoint_Local()
+                                Dim m As Matrix = App.Objects_3D(target).MeshX.mtx
+                                Assert.That((Vector3.TransformCoordinate(l, m) - Pick.ViewportPick_GetPickedPoint_Global()).Length, [Is].LessThan(0.001))
+                                Dim bbMin As Vector3 = App.Objects_3D(target).MeshX.bbmin, bbMax As Vector3 = App.Objects_3D(target).MeshX.bbmax
+                                For Each outside As Single In {bbMin.X - l.X, l.X - bbMax.X, bbMin.Y - l.Y, l.Y - bbMax.Y, bbMin.Z - l.Z, l.Z - bbMax.Z}
+                                    Assert.That(outside, [Is].LessThan(0.01), "local " & l.ToString)
+                                Next
+                            End Sub
+            onSurface()
+            ' A ray from halfway between the camera and the body hits the body.
+            Dim half As Vector3 = (DirectX.Camera.Pos + BodyPosition(target)) * 0.5F
+            Pick.RayPick(half, BodyPosition(target) - half)
+            Assert.That(Pick.Pick_GetPickedObjIndex(), [Is].EqualTo(target))
+            onSurface()
             Dim start As Vector3 = BodyPosition(target)
             DirectX.DX_MouseMove(New MouseEventArgs(MouseButtons.Left, 0, p.X, p.Y - 150, 0))
             RunFrames(20)
@@ -287,6 +311,18 @@ Namespace Global.BraviMex.Tests
             p = BodyPosition(App.ShootSpheres_First)
             Threading.Thread.Sleep(300)
             Assert.That(BodyPosition(App.ShootSpheres_First), [Is].EqualTo(p), "thread stopped")
+            ' A thread stopped before it has begun to run is stopped all the same.
+            DirectX.DX_ShootObject(400, 300)
+            Dim cycles = Sub()
+                             For i As Integer = 1 To 20
+                                 Bullet.Bullet_Thread_Start()
+                                 Bullet.Bullet_Thread_Stop()
+                             Next
+                         End Sub
+            Assert.That(Threading.Tasks.Task.Run(cycles).Wait(10000), [Is].True, "stop returns")
+            Dim all() As Vector3 = Enumerable.Range(0, App.Objects_3D.Length).Select(Function(i) BodyPosition(i)).ToArray()
+            Threading.Thread.Sleep(300)
+            Assert.That(Enumerable.Range(0, App.Objects_3D.Length).Select(Function(i) BodyPosition(i)).ToArray(), [Is].EqualTo(all), "thread stopped before it ran")
         End Sub
 
         <Test, Order(11)>
@@ -320,6 +356,22 @@ Namespace Global.BraviMex.Tests
                     Assert.That(Single.IsNaN(v) Or Single.IsInfinity(v), [Is].False, "filter " & filter)
                 Next
             Next
+
+            ' Where the effect's dump can't be written, shadows stay on; a message box that says
+            ' otherwise is closed after a second.
+            Dim dump As String = IO.Path.Combine(Application.StartupPath, "SmapFx.htm")
+            IO.File.Delete(dump)
+            IO.Directory.CreateDirectory(dump)
+            Dim closer As New Windows.Forms.Timer With {.Interval = 1000}
+            AddHandler closer.Tick, Sub() Process.Start("xdotool", "key Return").WaitForExit()
+            closer.Start()
+            Try
+                DirectX_Effects.Effects_Init(True)
+            Finally
+                closer.Stop()
+                IO.Directory.Delete(dump)
+            End Try
+            Assert.That(DirectX.DEBUG_DisableShadows, [Is].False, "dump folder not writable")
         End Sub
 
         <Test, Order(13)>
