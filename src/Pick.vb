@@ -108,7 +108,8 @@ Module Pick
 
                 ' 5: now intersect
                 Dim infoInter As IntersectInformation
-                If .MeshX.msh.Intersect(Vector3.TransformCoordinate(vNear, Matrix.Invert(.MeshX.mtx)), Vector3.TransformNormal(vDir, Matrix.Invert(.MeshX.mtx)), infoInter) Then
+                Dim mtxInv As Matrix = Matrix.Invert(.MeshX.mtx)
+                If .MeshX.msh.Intersect(Vector3.TransformCoordinate(vNear, mtxInv), Vector3.TransformNormal(vDir, mtxInv), infoInter) Then
                     If infoInter.Dist < dist Then
                         PickedObjIndex = i
                         triFaceid = infoInter.FaceIndex
@@ -117,7 +118,7 @@ Module Pick
 
                         ' CALCULATED HERE FOR BETTER PERFORMANCE AT LOWER FPS
                         PickedPoint_Global = vOrig + vDir * dist
-                        PickedPoint_Local = Vector3.TransformCoordinate(PickedPoint_Global, Matrix.Invert(Objects_3D(i).MeshX.mtx))
+                        PickedPoint_Local = Vector3.TransformCoordinate(PickedPoint_Global, mtxInv)
 
                     End If
                 End If
