@@ -1,7 +1,7 @@
 Namespace Global.BraviMex.Tests
 
     ''' <summary>
-    ''' The rules the jobs rest on: culling, the light projection, the settings file, the slots.
+    ''' The rules the program rests on: culling, the light projection, the settings file, the slots.
     ''' </summary>
     <TestFixture>
     Public Class RulesTests

@@ -3,11 +3,11 @@ Imports Microsoft.DirectX.Direct3D
 Namespace Global.BraviMex.Tests
 
     ''' <summary>
-    ''' One test a job, through the program as its start joins it. They share the one running
-    ''' program, so they run in order and the window closes last.
+    ''' One test for each thing the program does, driving the program as its start sets it up.
+    ''' They share the one running program, so they run in order and the window closes last.
     ''' </summary>
     <TestFixture, NonParallelizable>
-    Public Class JobTests
+    Public Class ProgramTests
 
         <Test, Order(1)>
         Public Sub Start_OpensSceneAndRunsTheLoop()
