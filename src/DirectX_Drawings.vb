@@ -309,11 +309,11 @@ Module DirectX_Drawings
         ' sky follows the light. For example, with DX_LightDirection 0: direction = -45, so
         ' BackMatRot is 142 for sunset and 88 for clouds. For any other sky type, BackMatRot keeps
         ' its previous value.
-        Dim direction As Single = CSng(DX_LightDirection - 45)
+        Dim direction As Single = DX_LightDirection - 45
 
         Select Case DX_SkyType
-            Case 0 : DX_BackMatRot = CSng(97 - direction)
-            Case 1 : DX_BackMatRot = CSng(43 - direction)
+            Case 0 : DX_BackMatRot = 97 - direction
+            Case 1 : DX_BackMatRot = 43 - direction
         End Select
 
         ' The vector (0,0,-1) is tilted up about X by the light height, then turned about Y by the
@@ -831,9 +831,9 @@ Module DirectX_Drawings
             ' Flat terrain draws subsets 0, 2 and 3 only.
             If Obj.DrawType = Bullet.DrawTypes.TERRAIN_FLAT Then
                 .Material = Materials(1)
-                Obj.MeshX.msh.DrawSubset(CInt(0))
-                Obj.MeshX.msh.DrawSubset(CInt(2))
-                Obj.MeshX.msh.DrawSubset(CInt(3))
+                Obj.MeshX.msh.DrawSubset(0)
+                Obj.MeshX.msh.DrawSubset(2)
+                Obj.MeshX.msh.DrawSubset(3)
             End If
             If Obj.DrawType = Bullet.DrawTypes.TERRAIN_MESH Then
                 .Material = Materials(7)
@@ -843,7 +843,7 @@ Module DirectX_Drawings
                 mtx.M11 = 60
                 mtx.M22 = 60
                 .SetTransform(TransformType.Texture1, mtx)
-                Obj.MeshX.msh.DrawSubset(CInt(0))
+                Obj.MeshX.msh.DrawSubset(0)
 
             End If
 
@@ -871,7 +871,7 @@ Module DirectX_Drawings
 
             ' The loop counts CarBody's materials but draws obj.MeshX.msh, so the object's mesh
             ' must have at least that many subsets in the same order.
-            For i = 0 To CInt(ExMeshes.CarBody.mat.Length - 1)
+            For i = 0 To ExMeshes.CarBody.mat.Length - 1
 
                 ' DEFAULT SETTINGS
                 .RenderState.CullMode = Cull.CounterClockwise
@@ -935,7 +935,7 @@ Module DirectX_Drawings
                         .Material = ExMeshes.CarBody.mat(i).Material3D
                 End Select
 
-                msh.DrawSubset(CInt(i))
+                msh.DrawSubset(i)
 
                 .TextureState(0).TextureTransform = TextureTransform.Disable
                 .TextureState(0).TextureCoordinateIndex = 0
@@ -956,19 +956,19 @@ Module DirectX_Drawings
                 .Transform.World = mtx_World
                 Effects_UpdateMatrices()
 
-                For j = 0 To CInt(ExMeshes.CarWheel.mat.Length - 1)
+                For j = 0 To ExMeshes.CarWheel.mat.Length - 1
                     ' Wheel subsets are matched by exact texture file name. A subset that matches
                     ' neither case is not drawn.
                     Select Case ExMeshes.CarWheel.mat(j).TextureFilename
                         Case "CAR3_RAD.JPG"
                             .SetTexture(0, Tex.ground)
                             .Material = Materials(11)
-                            ExMeshes.CarWheel.msh.DrawSubset(CInt(j))
+                            ExMeshes.CarWheel.msh.DrawSubset(j)
                         Case "CAR3_CHROME1", "CAR3_SIDE.JP"
                             .RenderState.CullMode = Cull.None
                             .SetTexture(0, Tex.DefaultGrey)
                             .Material = ExMeshes.CarWheel.mat(j).Material3D
-                            ExMeshes.CarWheel.msh.DrawSubset(CInt(j))
+                            ExMeshes.CarWheel.msh.DrawSubset(j)
                     End Select
                 Next
             Next
@@ -987,7 +987,7 @@ Module DirectX_Drawings
             .Transform.World = mtx_World
             DX_Device.Material = Materials(8)
             DX_Device.SetTexture(0, obj.Texture)
-            obj.MeshX.msh.DrawSubset(CInt(0))
+            obj.MeshX.msh.DrawSubset(0)
             .RenderState.CullMode = Cull.CounterClockwise
 
         End With
@@ -1003,7 +1003,7 @@ Module DirectX_Drawings
             .Transform.World = mtx_World
             DX_Device.Material = Materials(8)
             DX_Device.SetTexture(0, obj.Texture)
-            obj.MeshX.msh.DrawSubset(CInt(0))
+            obj.MeshX.msh.DrawSubset(0)
             .RenderState.CullMode = Cull.CounterClockwise
 
         End With
@@ -1018,7 +1018,7 @@ Module DirectX_Drawings
             .Transform.World = mtx_World
             DX_Device.Material = Materials(8)
             DX_Device.SetTexture(0, obj.Texture)
-            obj.MeshX.msh.DrawSubset(CInt(0))
+            obj.MeshX.msh.DrawSubset(0)
             .RenderState.CullMode = Cull.CounterClockwise
 
         End With
@@ -1028,7 +1028,7 @@ Module DirectX_Drawings
         With DX_Device
 
             Dim i As Integer
-            For i = 0 To CInt(Obj.MeshX.mat.Length - 1)
+            For i = 0 To Obj.MeshX.mat.Length - 1
                 ' The castle's textures are chosen by the exact file name stored in each subset's
                 ' material. Any other name gets the terracotta mud texture.
                 Select Case Obj.MeshX.mat(i).TextureFilename
@@ -1045,7 +1045,7 @@ Module DirectX_Drawings
                 End Select
                 .Material = Obj.MeshX.mat(i).Material3D
                 If DEBUG_ShowMovements AndAlso Obj.IsActive Then ShowMovementsWithDifferentColor(.Material)
-                Obj.MeshX.msh.DrawSubset(CInt(i))
+                Obj.MeshX.msh.DrawSubset(i)
             Next
         End With
     End Sub
@@ -1056,8 +1056,8 @@ Module DirectX_Drawings
             .SetTexture(0, Tex.DefaultGrey)
             .Material = Materials(12)
             .RenderState.CullMode = Cull.None
-            For i = 0 To CInt(Obj.MeshX.mat.Length - 1)
-                Obj.MeshX.msh.DrawSubset(CInt(i))
+            For i = 0 To Obj.MeshX.mat.Length - 1
+                Obj.MeshX.msh.DrawSubset(i)
             Next
             .RenderState.CullMode = Cull.CounterClockwise
         End With
@@ -1125,7 +1125,7 @@ Module DirectX_Drawings
             .TextureState(1).ColorOperation = TextureOperation.Disable
             .TextureState(1).AlphaOperation = TextureOperation.Disable
 
-            msh.DrawSubset(CInt(0))
+            msh.DrawSubset(0)
 
             .TextureState(0).TextureTransform = TextureTransform.Disable
             .TextureState(0).TextureCoordinateIndex = 0
@@ -1168,7 +1168,7 @@ Module DirectX_Drawings
             .TextureState(1).ColorOperation = TextureOperation.Disable
             .TextureState(1).AlphaOperation = TextureOperation.Disable
 
-            msh.DrawSubset(CInt(0))
+            msh.DrawSubset(0)
 
             .TextureState(0).TextureTransform = TextureTransform.Disable
             .TextureState(0).TextureCoordinateIndex = 0
@@ -1180,7 +1180,7 @@ Module DirectX_Drawings
 
             .Material = Materials(0)
             .SetTexture(0, Obj.Texture)
-            Obj.MeshX.msh.DrawSubset(CInt(0))
+            Obj.MeshX.msh.DrawSubset(0)
 
         End With
     End Sub
@@ -1204,7 +1204,7 @@ Module DirectX_Drawings
             .SamplerState(0).BorderColorValue = -12566512
             .SamplerState(0).AddressU = TextureAddress.Clamp
             .SamplerState(0).AddressV = TextureAddress.Border
-            Obj.MeshX.msh.DrawSubset(CInt(0))
+            Obj.MeshX.msh.DrawSubset(0)
             ' Addressing, transform and index are put back to the defaults set by
             ' SetDefaultRenderParams.
             .SamplerState(0).AddressU = TextureAddress.Wrap
@@ -1217,11 +1217,11 @@ Module DirectX_Drawings
         With DX_Device
 
             Dim i As Integer
-            For i = 0 To CInt(obj.MeshX.mat.Length - 1)
+            For i = 0 To obj.MeshX.mat.Length - 1
                 .SetTexture(0, obj.Texture)
                 .Material = obj.MeshX.mat(i).Material3D
                 If DEBUG_ShowMovements AndAlso obj.IsActive Then ShowMovementsWithDifferentColor(.Material)
-                obj.MeshX.msh.DrawSubset(CInt(i))
+                obj.MeshX.msh.DrawSubset(i)
             Next
         End With
     End Sub
@@ -1232,7 +1232,7 @@ Module DirectX_Drawings
     Private Sub DrawAllSubsets(ByVal m As Mesh)
         Dim i As Integer
         For i = 0 To (m.NumberAttributes - 1)
-            m.DrawSubset(CInt(i))
+            m.DrawSubset(i)
         Next
     End Sub
 
@@ -1294,18 +1294,18 @@ Module DirectX_Drawings
                     If DEBUG_HiQuality Then
                         DX_Device.Material = Materials(2)
                         DX_Device.SetTexture(0, Tex.iron_flo)
-                        obj.MeshX.msh.DrawSubset(CInt(0))
+                        obj.MeshX.msh.DrawSubset(0)
                         DX_Device.Material = Materials(3)
                         If DEBUG_ShowMovements AndAlso obj.IsActive Then ShowMovementsWithDifferentColor(.Material)
                         DX_Device.SetTexture(0, Tex.OldWood)
-                        obj.MeshX.msh.DrawSubset(CInt(1))
+                        obj.MeshX.msh.DrawSubset(1)
                     Else
                         DX_Device.Material = Materials(6)
                         If DEBUG_ShowMovements AndAlso obj.IsActive Then ShowMovementsWithDifferentColor(.Material)
                         DX_Device.SetTexture(0, Tex.iron_flo)
                         ' Low quality draws the shared Box mesh with the object's world matrix,
                         ' not obj.MeshX.msh.
-                        Meshes.Box.DrawSubset(CInt(0))
+                        Meshes.Box.DrawSubset(0)
                     End If
                 Case Bullet.DrawTypes.BARREL
                     ' Both barrel paths use material 4. High quality adds subset 1 with a metal
@@ -1314,20 +1314,20 @@ Module DirectX_Drawings
                         DX_Device.Material = Materials(4)
                         If DEBUG_ShowMovements AndAlso obj.IsActive Then ShowMovementsWithDifferentColor(.Material)
                         DX_Device.SetTexture(0, Tex.plateox2)
-                        obj.MeshX.msh.DrawSubset(CInt(0))
+                        obj.MeshX.msh.DrawSubset(0)
                         DX_Device.SetTexture(0, Tex.oldmetal)
-                        obj.MeshX.msh.DrawSubset(CInt(1))
+                        obj.MeshX.msh.DrawSubset(1)
                     Else
                         DX_Device.Material = Materials(4)
                         If DEBUG_ShowMovements AndAlso obj.IsActive Then ShowMovementsWithDifferentColor(.Material)
                         DX_Device.SetTexture(0, Tex.plateox2)
-                        obj.MeshX.msh.DrawSubset(CInt(0))
+                        obj.MeshX.msh.DrawSubset(0)
                     End If
                 Case Bullet.DrawTypes.BALL
                     DX_Device.Material = Materials(6)
                     If DEBUG_ShowMovements AndAlso obj.IsActive Then ShowMovementsWithDifferentColor(.Material)
                     DX_Device.SetTexture(0, Tex.iron_flo)
-                    obj.MeshX.msh.DrawSubset(CInt(0))
+                    obj.MeshX.msh.DrawSubset(0)
 
                 Case Bullet.DrawTypes.CAR
                     DrawCar(obj)

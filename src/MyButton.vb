@@ -318,10 +318,10 @@ Public Class MyButton
     Private Function ShapePath(ByVal r As Rectangle) As GraphicsPath
         Dim p As New GraphicsPath
         Dim lim As Integer = Math.Min(r.Width, r.Height) \ 2
-        Dim ul As Integer = Math.Max(0, Math.Min(lim, CInt(m_Corners.UpperLeft)))
-        Dim ur As Integer = Math.Max(0, Math.Min(lim, CInt(m_Corners.UpperRight)))
-        Dim lr As Integer = Math.Max(0, Math.Min(lim, CInt(m_Corners.LowerRight)))
-        Dim ll As Integer = Math.Max(0, Math.Min(lim, CInt(m_Corners.LowerLeft)))
+        Dim ul As Integer = Math.Max(0, Math.Min(lim, m_Corners.UpperLeft))
+        Dim ur As Integer = Math.Max(0, Math.Min(lim, m_Corners.UpperRight))
+        Dim lr As Integer = Math.Max(0, Math.Min(lim, m_Corners.LowerRight))
+        Dim ll As Integer = Math.Max(0, Math.Min(lim, m_Corners.LowerLeft))
         If ul > 0 Then p.AddArc(r.Left, r.Top, ul * 2, ul * 2, 180, 90) Else p.AddLine(r.Left, r.Top, r.Left, r.Top)
         If ur > 0 Then p.AddArc(r.Right - ur * 2, r.Top, ur * 2, ur * 2, 270, 90) Else p.AddLine(r.Right, r.Top, r.Right, r.Top)
         If lr > 0 Then p.AddArc(r.Right - lr * 2, r.Bottom - lr * 2, lr * 2, lr * 2, 0, 90) Else p.AddLine(r.Right, r.Bottom, r.Right, r.Bottom)

@@ -303,20 +303,20 @@ Module Sounds
                 Case SoundTypes.Castle ' similar to the Box, but slightly lower tones
                     index = FindNextFreeIndex(BoxIndex, BOX_FIRST, BOX_LAST)
                     ' Rnd is in [0, 1), so this gives 10000 to 20000 Hz.
-                    frequency = CSng(10000 + 10000 * Rnd())
+                    frequency = 10000 + 10000 * Rnd()
 
                 Case SoundTypes.Cloth  ' similar to the Box, but slightly lower tones
                     index = FindNextFreeIndex(BoxIndex, BOX_FIRST, BOX_LAST)
-                    frequency = CSng(3000 + 5000 * Rnd())
+                    frequency = 3000 + 5000 * Rnd()
                     Volume += 12 ' Little louder than the box
 
                 Case SoundTypes.Cylinder
                     index = FindNextFreeIndex(CylIndex, CYLINDER_FIRST, CYLINDER_LAST)
-                    frequency = CSng(12000 + 10000 * Rnd())
+                    frequency = 12000 + 10000 * Rnd()
 
                 Case SoundTypes.Box
                     index = FindNextFreeIndex(BoxIndex, BOX_FIRST, BOX_LAST)
-                    frequency = CSng(20000 + 20000 * Rnd())
+                    frequency = 20000 + 20000 * Rnd()
 
                 Case SoundTypes.Sphere
                     ' The first bounce after a shot is silent; clearing the flag lets the next
@@ -326,7 +326,7 @@ Module Sounds
                         index = -1
                     Else                                                           ' Play all other bounces
                         index = FindNextFreeIndex(BallIndex, BALL_FIRST, BALL_LAST)
-                        frequency = CSng(8000 + 15000 * Rnd())
+                        frequency = 8000 + 15000 * Rnd()
                     End If
 
                 Case SoundTypes.LittleSphere
@@ -344,12 +344,12 @@ Module Sounds
                         ' car to wall
                         Volume += 4                     ' Little louder for car crash
                         index = FindNextFreeIndex(CarIndex, CAR_FIRST, CAR_LAST)
-                        frequency = CSng(20000 + 40000 * Rnd())
+                        frequency = 20000 + 40000 * Rnd()
                     Else
                         ' impact instead a car crash
                         Volume -= 8                     ' Little lower for impacts
                         index = FindNextFreeIndex(CrashIndex, CRASH_FIRST, CRASH_LAST)
-                        frequency = CSng(25000 + 25000 * Rnd())
+                        frequency = 25000 + 25000 * Rnd()
                     End If
                 Case Else
                     index = -1
