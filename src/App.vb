@@ -2383,8 +2383,7 @@ Partial Module App
         Dim limitforce As Single
         ' Every car in Objects_3D gets the same motor value, not only VehicleActive; only the
         ' speed limit below differs per car.
-        For i As Integer = 0 To Objects_3D.Length - 1
-            Dim acc As Integer = i
+        For acc As Integer = 0 To Objects_3D.Length - 1
             ' Process only cars
             If Objects_3D(acc).ObjType = ObjTypes.CAR Then
                 Dim carMotor As Single = Motor
@@ -2425,8 +2424,7 @@ Partial Module App
         ' -----------------------------------------------------------
 
         ' Set the steering
-        For i As Integer = 0 To Objects_3D.Length - 1
-            Dim acc As Integer = i
+        For acc As Integer = 0 To Objects_3D.Length - 1
 
             ' Process only cars
             If Objects_3D(acc).ObjType = ObjTypes.CAR Then
@@ -2497,8 +2495,7 @@ Partial Module App
         '   SteeringAbsolute:  - complete left to + complete right
         ' -----------------------------------------------------------
         ' Set the steering
-        For i As Integer = 0 To Objects_3D.Length - 1
-            Dim acc As Integer = i
+        For acc As Integer = 0 To Objects_3D.Length - 1
             ' Process only cars
             If Objects_3D(acc).ObjType = ObjTypes.CAR Then
                 Objects_3D(acc).Steering = SteeringAbsolute
@@ -2525,8 +2522,7 @@ Partial Module App
         ' -----------------------------------------------------------
 
         ' Process all vehicles
-        For i As Integer = 0 To Objects_3D.Length - 1
-            Dim acc As Integer = i
+        For acc As Integer = 0 To Objects_3D.Length - 1
 
             ' Process only cars
             If Objects_3D(acc).ObjType = ObjTypes.CAR Then
@@ -2603,15 +2599,13 @@ Partial Module App
         Dim appmtx As Matrix = Matrix.Scaling(Scale) * Matrix.RotationY(4) * Matrix.Translation(Position)
         ' Every soft object is also turned 4 radians about Y, whatever Position and Scale are
         ' passed.
-        Dim mySoftObjMesh As Microsoft.DirectX.Direct3D.Mesh
 
         ' Create the physics object
-        mySoftObjMesh = _Mesh
         ' Sets LastBtIndex, which the caller's tune calls read next.
-        LastBtIndex = Bullet_CreateSoftObjectFromMesh(mySoftObjMesh, appmtx, Mass, Margin, BendingConstraintsDist)
+        LastBtIndex = Bullet_CreateSoftObjectFromMesh(_Mesh, appmtx, Mass, Margin, BendingConstraintsDist)
 
         ' Create the 3D Graphics Object
-        App_CreateSoftObject = App_Create3dObject(LastBtIndex, Bullet_Object_GetMatrixScaled(LastBtIndex), mySoftObjMesh, _Texture, DrawTypes.SOFT_OBJECT, ObjTypes.SOFT_OBJECT, Sounds.SoundTypes.Cloth, False, True, True)
+        App_CreateSoftObject = App_Create3dObject(LastBtIndex, Bullet_Object_GetMatrixScaled(LastBtIndex), _Mesh, _Texture, DrawTypes.SOFT_OBJECT, ObjTypes.SOFT_OBJECT, Sounds.SoundTypes.Cloth, False, True, True)
 
 
         ' Create the array for storing the soft body Nodes

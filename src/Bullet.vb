@@ -400,8 +400,7 @@ Module Bullet
     Private Function DX_FindCollidingObject(ByVal ObjIndex As Integer) As Integer
         ' Pick3D if exists
         RayPick(Objects_3D(ObjIndex).Position, Objects_3D(ObjIndex).GlobalSpeed, ObjIndex)
-        Dim i As Integer = Pick_GetPickedObjIndex()
-        Return i
+        Return Pick_GetPickedObjIndex()
     End Function
 
     ' _____________________________________________________________________
@@ -670,8 +669,7 @@ Module Bullet
         If Node >= 0 And Node < nNodes Then
             Return Nodes(Node)
         Else
-            Dim p As New Vector3(0, 0, 0)
-            Return p
+            Return New Vector3(0, 0, 0)
         End If
     End Function
 

@@ -289,8 +289,6 @@ Module DirectX
     '------------------------------------------------------------------------------------------------Pick object
 
     Friend Sub DirectX_MoveObjectStart(ByVal x As Integer, ByVal y As Integer)
-        Dim WndWidth As Integer = Form1.DisplayRectangle.Width
-        Dim WndHeight As Integer = Form1.DisplayRectangle.Height
         TransformXyToViewportSize(x, y)
         DX_UpdateCameraParams()
 
@@ -447,8 +445,7 @@ Module DirectX
         If v.Y > 9000 Then v.Y = 9000
         If v.Y < -9000 Then v.Y = -9000
 
-        Dim p As New Point(CInt(v.X), CInt(v.Y))
-        Return p
+        Return New Point(CInt(v.X), CInt(v.Y))
 
     End Function
 
@@ -699,9 +696,8 @@ Module DirectX
         Dim o As App.Object_3D = App.Objects_3D(LookAtObjectIndex)
         Dim ObjPos As Vector3 = Bullet.Bullet_Object_GetPosition(o.BulletIndex)
         DX_UpdateCameraParams()
-        Dim m As Matrix = Matrix.LookAtLH(Camera.Pos, ObjPos, VEC3(0, 1, 0))
         ' If the physics position is NaN, the previous view is kept.
-        If Not Single.IsNaN(ObjPos.X) Then mtx_CameraView = m
+        If Not Single.IsNaN(ObjPos.X) Then mtx_CameraView = Matrix.LookAtLH(Camera.Pos, ObjPos, VEC3(0, 1, 0))
 
     End Sub
 

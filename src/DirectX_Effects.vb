@@ -678,10 +678,8 @@ Module DirectX_Effects
       ' compute skewing matrix, no Z buffer error version
       zi2d *= (1.0F / zi2dLength)
 
-      Dim lightCasterPoints((point_ShadowCasterList.Length) - 1) As Vector3
-      Dim lightReceiverPoints((point_ShadowReceiverList.Length) - 1) As Vector3
-      lightCasterPoints = Vector3.TransformCoordinate(point_ShadowCasterList, lightLookAtViewSpace)
-      lightReceiverPoints = Vector3.TransformCoordinate(point_ShadowReceiverList, lightLookAtViewSpace)
+      Dim lightCasterPoints() As Vector3 = Vector3.TransformCoordinate(point_ShadowCasterList, lightLookAtViewSpace)
+      Dim lightReceiverPoints() As Vector3 = Vector3.TransformCoordinate(point_ShadowReceiverList, lightLookAtViewSpace)
 
       ' the nearest point along the skew direction
       Dim minCaster As Single = 1

@@ -124,13 +124,11 @@ Module Functions
     End Sub
     ' VEC3:   create a Vector3  from (x, y, z)
     Friend Function VEC3(ByVal x As Single, ByVal y As Single, ByVal z As Single) As DX.Vector3
-        Dim v As New DX.Vector3(x, y, z)
-        VEC3 = v
+        Return New DX.Vector3(x, y, z)
     End Function
     ' VEC4:   create a Vector4  from (x, y, z, w)
     Friend Function VEC4(ByVal x As Single, ByVal y As Single, ByVal z As Single, ByVal w As Single) As DX.Vector4
-        Dim v As New DX.Vector4(x, y, z, w)
-        VEC4 = v
+        Return New DX.Vector4(x, y, z, w)
     End Function
 
     ' CreateDefaultTexture:  create texture for doodads (filled with plain gray)

@@ -138,7 +138,6 @@ Module Pick
         ' Returns a point under pixel (x, y) on the plane at f_FarPlane in front of the camera,
         ' not a direction.
         Dim org As Vector3 = Camera.Pos
-        Dim trg As Vector3 = Camera.At
         Dim Vx, Vy, Vd, Vn As Vector3
         Dim angle As Single
 

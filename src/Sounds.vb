@@ -241,10 +241,9 @@ Module Sounds
         mtx.Invert()
         Lstn.Top = VEC3(mtx.M21, mtx.M22, mtx.M23)
         Lstn.Front = VEC3(mtx.M31, mtx.M32, mtx.M33)
-        Dim Pos As Vector3 = VEC3(mtx.M41, mtx.M42, mtx.M43)
 
         With DS_Listener
-            .Position = Pos
+            .Position = VEC3(mtx.M41, mtx.M42, mtx.M43)
             .Orientation = Lstn
             ' Until some 3D sound has started, listener changes stay deferred.
             If SomeSoundPlayed Then
