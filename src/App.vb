@@ -685,11 +685,11 @@ Partial Module App
 
                 ' Create a DUCK
                 Dim acc_f1, acc_f2 As Integer
-                Dim rfrog1, rfrog2 As Vector3
+                Dim rduck1, rduck2 As Vector3
                 ' The ducks are placed 0.5 below rope nodes 16 and 23 and are joined to them
                 ' through duck node 288.
-                rfrog1 = Bullet_SoftObj_GetNodePosition(bodyAcc, 16)
-                acc_f1 = App_CreateSoftObject(LoadMesh("Duck812.x", True), Tex.Duck_spheric, rfrog1 + VEC3(0, -0.5, 0), _
+                rduck1 = Bullet_SoftObj_GetNodePosition(bodyAcc, 16)
+                acc_f1 = App_CreateSoftObject(LoadMesh("Duck812.x", True), Tex.Duck_spheric, rduck1 + VEC3(0, -0.5, 0), _
                                               VEC3(1, 1, 1), 10, 0.1, 1)
                 ' Then tune params for this object
                 Bullet_SoftObj_TuneParams(LastBtIndex, 0.7, 0.3, 0.01, 0.5, 0.99, 0.99, 0.3, 0.99)
@@ -697,8 +697,8 @@ Partial Module App
                 Bullet_SoftObj_TuneSolverParams(LastBtIndex, 1.0, 0, 2, 0, 4, 1.0)
 
                 ' Create another DUCK
-                rfrog2 = Bullet_SoftObj_GetNodePosition(bodyAcc, 23)
-                acc_f2 = App_CreateSoftObject(LoadMesh("Duck812.x", True), Tex.Duck_spheric, rfrog2 + VEC3(0, -0.5, 0), _
+                rduck2 = Bullet_SoftObj_GetNodePosition(bodyAcc, 23)
+                acc_f2 = App_CreateSoftObject(LoadMesh("Duck812.x", True), Tex.Duck_spheric, rduck2 + VEC3(0, -0.5, 0), _
                                               VEC3(1, 1, 1), 10, 0.1, 1)
                 Bullet_SoftObj_TuneParams(LastBtIndex, 0.7, 0.3, 0.01, 0.5, 0.7, 0.9, 0.3, 0.9)
                 Bullet_SoftObj_TuneVolumeParams(LastBtIndex, 0, 0, 0, 0.4, 0)
@@ -1608,10 +1608,10 @@ Partial Module App
                 ' ---------------------------------------------------
 
                 ' Create the parachute
-                Dim appCar1 As Integer = App_CreateParachute(VEC3(0, 70, +5), True)
+                Dim appPar1 As Integer = App_CreateParachute(VEC3(0, 70, +5), True)
 
                 ' I want always look at the first parachute
-                LookAtObjectIndex = appCar1
+                LookAtObjectIndex = appPar1
 
 
                 ' With True, the ropes join the cloth directly instead of going through rigid

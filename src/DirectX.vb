@@ -742,11 +742,11 @@ Module DirectX
     Friend Sub DX_UpdateCameraParams()
         ' The inverse of the view matrix is the camera's world matrix. Its position and axis
         ' vectors give Camera.Pos, Dir, Up and Right.
-        Dim Interval As Matrix = Matrix.Invert(mtx_CameraView)
-        Camera.Pos = Functions.Matrix_GetVectorPos(Interval)
-        Camera.Dir = Functions.Matrix_GetVectorDir(Interval)
-        Camera.Up = Functions.Matrix_GetVectorUp(Interval)
-        Camera.Right = Functions.Matrix_GetVectorRight(Interval)
+        Dim Cam As Matrix = Matrix.Invert(mtx_CameraView)
+        Camera.Pos = Functions.Matrix_GetVectorPos(Cam)
+        Camera.Dir = Functions.Matrix_GetVectorDir(Cam)
+        Camera.Up = Functions.Matrix_GetVectorUp(Cam)
+        Camera.Right = Functions.Matrix_GetVectorRight(Cam)
         Camera.At = Camera.Pos + Camera.Dir
     End Sub
 

@@ -779,7 +779,7 @@ Module DirectX_Effects
                               -boxMin.X / (boxMax.X - boxMin.X), -boxMin.Y / (boxMax.Y - boxMin.Y), -minZ / (maxZ - minZ), 1)
 
     ' Stretches X,Y from 0..1 to -1..1 and keeps Z in 0..1, the Direct3D clip ranges.
-    Dim MatrixTranspose As Matrix = Matrix_Build( _
+    Dim unitToClip As Matrix = Matrix_Build( _
                                      2, 0, 0, 0, _
                                      0, 2, 0, 0, _
                                      0, 0, 1, 0, _
@@ -787,7 +787,7 @@ Module DirectX_Effects
 
     ' The points were gathered in view space, so the camera view comes first and the result takes
     ' world coordinates.
-    mtx_LightViewProj = mtx_CameraView * light_ProjectionMatrix * inversion * MatrixTranspose
+    mtx_LightViewProj = mtx_CameraView * light_ProjectionMatrix * inversion * unitToClip
 
     If skewed Then ' se non ho fatto la matrice di skew non posso estrarre la coppia di piani più vicini
       f_ZetaRange = 1.0F / (maxZ - minZ)
