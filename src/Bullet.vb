@@ -468,7 +468,7 @@ Module Bullet
         Dim sizeCustomVertex As Integer = VertexInformation.GetFormatSize(m.VertexFormat)
 
         ' Angle between spokes is 2π / nFaces. For example, nFaces = 8 gives about 0.785 rad.
-        Dim da As Single = 6.2831855F / nFaces
+        Dim da As Single = 2 * Math.PI / nFaces
 
         Dim PosA As Vector3 = SoftNodes(0)
         Dim PosB As Vector3

@@ -88,7 +88,7 @@ Module Sounds
         soundPath = System.Windows.Forms.Application.StartupPath + "\Media\Sounds\" ' path to sounds
 
         ' load sounds into sound buffer
-        Load3DSound(0, "Bar01.wav")
+        Load3DSound(CYLINDER_FIRST, "Bar01.wav")
         ' Slots 9 to 13 reuse Bar01 to Bar05 so the cylinder range holds 18 buffers and the same
         ' clip can overlap itself.
         Load3DSound(1, "Bar02.wav")
@@ -134,8 +134,7 @@ Module Sounds
         Load3DSound(36, "Car02.wav")
         Load3DSound(CAR_LAST, "Car03.wav")
 
-        ' Must stay at CarMotorIndex.
-        Load3DSound(38, "Motor_Car1.wav")
+        Load3DSound(CarMotorIndex, "Motor_Car1.wav")
 
     End Sub
 
