@@ -76,8 +76,8 @@ Module Pick
                         dist = infoInter.Dist
 
                         ' CALCULATED HERE FOR BETTER PERFORMANCE AT LOWER FPS
-                        PickedPoint_Global = Vector3.TransformCoordinate(vNear + vDir * dist, Objects_3D(i).MeshX.mtx)
-                        PickedPoint_Local = Vector3.TransformCoordinate(PickedPoint_Global, Matrix.Invert(Objects_3D(i).MeshX.mtx))
+                        PickedPoint_Local = vNear + vDir * dist
+                        PickedPoint_Global = Vector3.TransformCoordinate(PickedPoint_Local, Objects_3D(i).MeshX.mtx)
 
                     End If
                 End If
